@@ -1,0 +1,70 @@
+''' <summary>
+''' Two-byte record count of company activities.
+''' </summary>
+Public Class NoOfCompanyActivityRecords
+
+#Region " Constructors "
+
+  Public Sub New()
+
+  End Sub
+
+  Public Sub New(ByVal Buffer As Byte())
+    SetBuffer(Buffer)
+  End Sub
+
+#End Region
+
+#Region " Public Properties "
+
+  Private myBuffer As Byte() = Nothing
+  Public Property Buffer() As Byte()
+    Get
+      Return myBuffer
+    End Get
+    Set(ByVal Value As Byte())
+      SetBuffer(Value)
+    End Set
+  End Property
+
+  Private meStatus As Enumerations.Status = Enumerations.Status.Unknown
+  Public ReadOnly Property Status() As Enumerations.Status
+    Get
+      Return meStatus
+    End Get
+  End Property
+
+#End Region
+
+#Region " Private Procedures "
+
+  ''' <summary>
+  ''' Exactly two bytes are required; other lengths set Status Invalid and clear the buffer. A
+  ''' Nothing buffer throws on Length.
+  ''' </summary>
+  Private Sub SetBuffer(ByVal Buffer As Byte())
+    If Buffer.Length = 2 Then
+      myBuffer = Buffer
+      meStatus = Enumerations.Status.Valid
+    Else
+      myBuffer = Nothing
+      meStatus = Enumerations.Status.Invalid
+    End If
+  End Sub
+
+#End Region
+
+#Region "Public Procedures "
+
+  Public Function ToInt32() As Integer
+    ' Before any buffer is set, Status stays Unknown and the result is 0.
+    If meStatus > Enumerations.Status.Unknown Then
+      Return ByteConverter.ToInt32(myBuffer)
+    Else
+      Return 0
+    End If
+  End Function
+
+#End Region
+
+End Class

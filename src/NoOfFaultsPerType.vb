@@ -1,0 +1,66 @@
+Option Explicit On
+Option Strict On
+
+''' <summary>
+''' One-byte count of faults per type.
+''' </summary>
+Public Class NoOfFaultsPerType
+
+	Private myBuffer() As Byte = Nothing 'Rohdaten Dekodiert
+	Private meStatus As Enumerations.Status = Enumerations.Status.Null 'Status, welcher der Rohdaten
+
+#Region "Konstruktoren"
+	Public Sub New()
+		' nur zur Initialisierung, damit man einer Variablen ohne eigenen Buffer 
+		' einen Wert zuweisen kann
+	End Sub
+
+	Public Sub New(ByVal Buffer() As Byte)
+		SetBuffer(Buffer)
+	End Sub
+#End Region
+
+#Region "Dekodierung"
+	''' <summary>Public-Property für einen Zugriff auf den internen Buffer</summary>
+	Public Property Buffer() As Byte()
+		Get
+			Return myBuffer
+		End Get
+		Set(ByVal Value() As Byte)
+			SetBuffer(Value)
+		End Set
+	End Property
+
+	''' <summary>Public-Property für einen Zugriff auf den Status der Dekodierung</summary>
+	Public ReadOnly Property Status() As Enumerations.Status
+		Get
+			Return meStatus
+		End Get
+	End Property
+
+	''' <summary>Kopiert die Daten in den internen Buffer und setzt den Status auf Init</summary>
+	''' <param name="Buffer">Rohdaten, welche der Property zugewiesen werden sollen</param>
+	Private Sub SetBuffer(ByVal Buffer() As Byte)
+		' Exactly 1 byte; any other length gives status -1.
+		If Buffer.Length = 1 Then
+			myBuffer = Buffer
+			meStatus = Enumerations.Status.Init
+		Else
+			myBuffer = Nothing
+			meStatus = CType(-1, Enumerations.Status)
+		End If
+	End Sub
+
+#End Region
+
+	Public Function ToInt32() As Integer
+		If CType(meStatus, Integer) > 0 Then
+			' Range is 0 to 255. 0 is also returned for invalid data or before any buffer is
+			' set, so check Status to tell a zero count from a missing one.
+			Return CInt(myBuffer(0))
+		Else
+			Return 0
+		End If
+	End Function
+
+End Class

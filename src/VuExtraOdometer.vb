@@ -1,0 +1,97 @@
+''' <summary>
+''' Layout: 2 leading bytes, a 2-byte record count, count × 8 bytes of odometer records, and
+''' then an optional 128-byte signature.
+''' </summary>
+Public Class VuExtraOdometer
+    Inherits TachoSignature
+    Private moVuOdometerData As VuOdometerData
+
+    Public Sub New()
+        myBuffer = Nothing
+        meStatus = 0
+    End Sub
+
+    Public Sub New(ByVal Buffer As Byte())
+        SetBuffer(Buffer)
+    End Sub
+
+    Public Property Buffer() As Byte()
+        Get
+            Return myBuffer
+        End Get
+        Set(ByVal Value As Byte())
+            SetBuffer(Value)
+        End Set
+    End Property
+
+    ' set buffer
+    Private Sub SetBuffer(ByVal Buffer As Byte())
+        If Buffer.Length > 0 Then
+            myBuffer = Buffer
+            meStatus = meStatus.Valid
+        Else
+            myBuffer = Nothing
+            meStatus = meStatus.NotValid
+        End If
+        moVuOdometerData = Nothing
+        moSignature = Nothing
+    End Sub
+
+    Private Sub Expand()
+        If meStatus = meStatus.Valid Then
+            Dim i As Integer = 2
+            Dim record_no As Integer = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, i, 2))
+            i += 2
+
+            ' A count larger than the buffer holds is cut down to whole 8-byte records. For
+            ' example, count 10 in a 50-byte buffer leaves 46 bytes, so n = 40 (5 records).
+            Dim n As Integer = record_no * 8
+            If n > myBuffer.Length - i Then
+                n = (Math.Max(0, myBuffer.Length - i) \ 8) * 8
+            End If
+            moVuOdometerData = New VuOdometerData(ByteConverter.SubArray(myBuffer, i, n))
+            i += n
+
+            ' The signature is taken only if 128 bytes remain after the records. Otherwise it
+            ' stays Nothing and Check reports NoSignature.
+            If i + 128 <= myBuffer.Length Then
+                moSignature = New Signature(ByteConverter.SubArray(myBuffer, i, 128))
+            End If
+
+            meStatus = meStatus.DataAvailable
+        End If
+    End Sub
+
+    Public ReadOnly Property VuOdometerData() As VuOdometerData
+        Get
+            Expand()
+            Return moVuOdometerData
+        End Get
+    End Property
+
+    Public Overrides Property Signature() As Signature
+        Get
+            Expand()
+            Return MyBase.Signature
+        End Get
+        Set(ByVal Value As Signature)
+            moSignature = Value
+        End Set
+    End Property
+
+    Public Overrides Sub Check(ByVal MemberStateCertificate As Certificate, ByVal EquipmentCertificate As Certificate)
+        Expand()
+        If moSignature Is Nothing Then
+            meStatus = meStatus.NoSignature
+        Else
+            ' The signed span is fixed by the buffer length, from offset 2 up to the last 128
+            ' bytes, whatever the record count says.
+            If moSignature.Check(ByteConverter.SubArray(myBuffer, 2, myBuffer.Length - 128 - 2), MemberStateCertificate, EquipmentCertificate) = True Then
+                meStatus = meStatus.SignatureValid
+            Else
+                meStatus = meStatus.SignatureNotValid
+            End If
+        End If
+    End Sub
+
+End Class
