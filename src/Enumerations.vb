@@ -39,6 +39,7 @@ Public Module Enumerations
     Failed = -15
     StatusMissing = -16
     BufferNotLoaded = -17
+    NotValid = -18
 
     ' Accepted or decoded data
     Unchecked = 1
@@ -63,6 +64,7 @@ Public Module Enumerations
     BufferExpanded = 20
     TrepOK = 21
     VUTrepsOK = 22
+    DataAvailable = 23
 
     ' Signature results
     NoSignature = 101
@@ -80,6 +82,7 @@ Public Module Enumerations
     Signature_Successfully_Verified = 116
     SignCheckOK = 117
     Check_SuccessOK = 118
+    SignatureValid = 119
     VerifyError = 121
     SignatureInvalid = 122
     SignatureFault = 123
@@ -89,6 +92,7 @@ Public Module Enumerations
     SignCheckError = 127
     ErrorInvalidSignature = 128
     Check_ErrorSignatureInvalid = 129
+    SignatureNotValid = 130
   End Enum
 
   ''' <summary>

@@ -15,7 +15,7 @@ Imports System.Reflection
 <Assembly: System.Reflection.AssemblyCompanyAttribute("GARTENIA.Tacho"),  _
  Assembly: System.Reflection.AssemblyConfigurationAttribute("Debug"),  _
  Assembly: System.Reflection.AssemblyFileVersionAttribute("1.0.0.0"),  _
- Assembly: System.Reflection.AssemblyInformationalVersionAttribute("1.0.0+c60a686ab71cb5d20dc7e6b765cff2b5de9ff31f"),  _
+ Assembly: System.Reflection.AssemblyInformationalVersionAttribute("1.0.0+f6a43058e48a09d7f705e68dae7e3024de8f4f8f"),  _
  Assembly: System.Reflection.AssemblyProductAttribute("GARTENIA.Tacho"),  _
  Assembly: System.Reflection.AssemblyTitleAttribute("GARTENIA.Tacho"),  _
  Assembly: System.Reflection.AssemblyVersionAttribute("1.0.0.0")> 

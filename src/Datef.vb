@@ -1,0 +1,64 @@
+Option Explicit On
+Option Strict On
+
+''' <summary>
+''' 4-byte date in BCD, yyyymmdd, as the card holder's birth date is coded.
+''' </summary>
+Public Class Datef
+
+	Private myBuffer() As Byte = Nothing 'Rohdaten Dekodiert
+	Private meStatus As Enumerations.Status = Enumerations.Status.Null 'Status, welcher der Rohdaten
+
+#Region "Konstruktoren"
+	Public Sub New()
+	End Sub
+
+	Public Sub New(ByVal Buffer() As Byte)
+		SetBuffer(Buffer)
+	End Sub
+#End Region
+
+#Region "Dekodierung"
+	''' <summary>Public-Property für einen Zugriff auf den internen Buffer</summary>
+	Public Property Buffer() As Byte()
+		Get
+			Return myBuffer
+		End Get
+		Set(ByVal Value() As Byte)
+			SetBuffer(Value)
+		End Set
+	End Property
+
+	''' <summary>Public-Property für einen Zugriff auf den Status der Dekodierung</summary>
+	Public ReadOnly Property Status() As Enumerations.Status
+		Get
+			Return meStatus
+		End Get
+	End Property
+
+	''' <summary>Kopiert die Daten in den internen Buffer und setzt den Status auf Init</summary>
+	Private Sub SetBuffer(ByVal Buffer() As Byte)
+		' Exactly 4 bytes; any other length gives status -1.
+		If Buffer.Length = 4 Then
+			myBuffer = Buffer
+			meStatus = Enumerations.Status.Init
+		Else
+			myBuffer = Nothing
+			meStatus = CType(-1, Enumerations.Status)
+		End If
+	End Sub
+#End Region
+
+	''' <summary>
+	''' The date; for invalid data or a date that does not exist (00000000 for none) the
+	''' DateTime default of 0001-01-01.
+	''' </summary>
+	Public Function ToDate() As DateTime
+		Dim dDate As DateTime = Nothing
+		If CType(meStatus, Integer) > 0 Then
+			DateTime.TryParseExact(ByteConverter.ToHex(myBuffer), "yyyyMMdd", Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, dDate)
+		End If
+		Return dDate
+	End Function
+
+End Class

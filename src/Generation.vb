@@ -1,0 +1,68 @@
+Option Explicit On
+Option Strict On
+
+''' <summary>
+''' One-byte generation of a card or vehicle unit: 1 first, 2 second generation.
+''' </summary>
+Public Class Generation
+
+	Private myBuffer() As Byte = Nothing 'Rohdaten Dekodiert
+	Private meStatus As Enumerations.Status = Enumerations.Status.Null 'Status, welcher der Rohdaten
+
+#Region "Konstruktoren"
+	Public Sub New()
+	End Sub
+
+	Public Sub New(ByVal Buffer() As Byte)
+		SetBuffer(Buffer)
+	End Sub
+#End Region
+
+#Region "Dekodierung"
+	''' <summary>Public-Property für einen Zugriff auf den internen Buffer</summary>
+	Public Property Buffer() As Byte()
+		Get
+			Return myBuffer
+		End Get
+		Set(ByVal Value() As Byte)
+			SetBuffer(Value)
+		End Set
+	End Property
+
+	''' <summary>Public-Property für einen Zugriff auf den Status der Dekodierung</summary>
+	Public ReadOnly Property Status() As Enumerations.Status
+		Get
+			Return meStatus
+		End Get
+	End Property
+
+	''' <summary>Kopiert die Daten in den internen Buffer und setzt den Status auf Init</summary>
+	Private Sub SetBuffer(ByVal Buffer() As Byte)
+		' Exactly 1 byte; any other length gives status -1.
+		If Buffer.Length = 1 Then
+			myBuffer = Buffer
+			meStatus = Enumerations.Status.Init
+		Else
+			myBuffer = Nothing
+			meStatus = CType(-1, Enumerations.Status)
+		End If
+	End Sub
+#End Region
+
+	Public Function ToInt32() As Integer
+		If CType(meStatus, Integer) > 0 Then
+			Return CInt(myBuffer(0))
+		Else
+			Return 0
+		End If
+	End Function
+
+	Public Overrides Function ToString() As String
+		If CType(meStatus, Integer) > 0 Then
+			Return ToInt32().ToString()
+		Else
+			Return Nothing
+		End If
+	End Function
+
+End Class
