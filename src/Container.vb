@@ -80,28 +80,28 @@ Public Class Container
     ' Every constructor writes the shared language, so creating a Container resets it for all
     ' instances.
     meStatus = Enumerations.Status.Unknown
-    fsLanguage = "DE"
+    Me.Language = "DE"
   End Sub
 
   ' Container Sub New
   ' --------- -------
   Public Sub New(ByVal Buffer As Byte())
     SetBuffer(Buffer)
-    fsLanguage = "DE"
+    Me.Language = "DE"
   End Sub
 
   ' Container Sub New
   ' --------- -------
   Public Sub New(ByVal Language As String)
     meStatus = Enumerations.Status.Unknown
-    fsLanguage = Language
+    Me.Language = Language
   End Sub
 
   ' Container Sub New
   ' --------- -------
   Public Sub New(ByVal Buffer As Byte(), ByVal Language As String)
     SetBuffer(Buffer)
-    fsLanguage = Language
+    Me.Language = Language
   End Sub
 
   ' Container Buffer
@@ -158,6 +158,10 @@ Public Class Container
       meStatus = Enumerations.Status.ErrorInitial
       Exit Sub
     End If
+    moCard = Nothing
+    moVU = Nothing
+    moGARTENIACrypt = Nothing
+    moGARTENIAInfo = Nothing
     If Buffer.Length > 0 Then
       myBuffer = Buffer
       ' Buffers of 8 bytes or fewer are rejected, since the marker tests read indexes 0 to 5.
