@@ -58,17 +58,12 @@ Public Class Strings
   ''' given; Nothing where the table lacks the key or has no text for the language.
   ''' </summary>
   Public Function GetString(ByVal Key As String, ByVal ParamArray Args() As String) As String
-    If Key Is Nothing Then Return Nothing
     Dim oTexts As Dictionary(Of String, String) = Nothing
     If Not moTable.TryGetValue(Key, oTexts) Then Return Nothing
     Dim sText As String = Nothing
     If Not oTexts.TryGetValue(msLanguage, sText) Then Return Nothing
     If Args IsNot Nothing AndAlso Args.Length > 0 Then
-      Try
-        sText = String.Format(sText, Args)
-      Catch ex As FormatException
-        ' A malformed text is returned unformatted.
-      End Try
+      sText = String.Format(sText, Args)
     End If
     Return sText
   End Function
@@ -82,12 +77,7 @@ Public Class Strings
     Else
       For Each oAssembly As Reflection.Assembly In AppDomain.CurrentDomain.GetAssemblies()
         If oAssembly.IsDynamic Then Continue For
-        Dim oStream As Stream = Nothing
-        Try
-          oStream = oAssembly.GetManifestResourceStream(msFileName)
-        Catch ex As Exception
-          oStream = Nothing
-        End Try
+        Dim oStream As Stream = oAssembly.GetManifestResourceStream(msFileName)
         If oStream IsNot Nothing Then
           Using oStream
             oDoc = XDocument.Load(oStream)

@@ -1,3 +1,6 @@
+' The texts and their language are shared by the whole library, so the tests run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' Builds the tests' tachograph data: hex text to bytes, and parts joined in order.
 ''' </summary>
