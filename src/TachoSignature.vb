@@ -17,6 +17,12 @@ Public MustInherit Class TachoSignature
     End Set
   End Property
 
+  Public ReadOnly Property Status As Enumerations.Status
+    Get
+      Return meStatus
+    End Get
+  End Property
+
   ''' <summary>
   ''' Checks the signature against the member-state certificate and the card's or VU's
   ''' certificate, and leaves the result in the status.

@@ -186,10 +186,11 @@ Public Class VU2
 
 	Public Function VerifySignature(ByVal oCert As ECCertificate, ByVal sSignature As String, ByVal bySignData As String) As Boolean
 		Dim sId As String = GetDomainParameterIdentifier(oCert.DomainParameters)
-		' PublicPoint is hex: the first byte (two characters) is skipped, then 32 bytes of X
-		' and 32 bytes of Y are read.
-		Dim byX As Byte() = FromHex(oCert.PublicPoint.Substring(2, 64))
-		Dim byY As Byte() = FromHex(oCert.PublicPoint.Substring(66, 64))
+		' PublicPoint is hex: the first byte (two characters) is skipped, then X and Y follow,
+		' each half of the remaining characters.
+		Dim iCoordinateLength As Integer = (oCert.PublicPoint.Length - 2) \ 2
+		Dim byX As Byte() = FromHex(oCert.PublicPoint.Substring(2, iCoordinateLength))
+		Dim byY As Byte() = FromHex(oCert.PublicPoint.Substring(2 + iCoordinateLength, iCoordinateLength))
 		Dim byData As Byte() = FromHex(bySignData)
 		Dim bySig As Byte() = FromHex(sSignature)
 		Dim bVerified As Boolean = Verify(byX, byY, sId, byData, bySig)

@@ -1,0 +1,2 @@
+Public Class VuTests
+End Class
