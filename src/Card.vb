@@ -205,7 +205,7 @@ Public Class Card
         moControlCardControlActivityData = Nothing
         moCompanyActivityData = Nothing
         moCardVehicleUnitsUsed = Nothing
-        moGNSSPlaces = Nothing
+        moGNSSContinuousDriving = Nothing
     End Sub
 
     Private Sub Expand()

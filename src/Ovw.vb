@@ -68,6 +68,7 @@ Public Class VU
         moVuD1D2Status = Nothing
         moVuExtraOdometer = Nothing
         moVuExtraSpeed = Nothing
+        moVuUnknownTreps = Nothing
     End Sub
 
     Private Sub Expand()

@@ -90,8 +90,8 @@ Private Sub Expand()
                 moManualInputFlag = New ManualInputFlag(ByteConverter.SubArray(myBuffer, 128, 1))
             Else
                 ' The card number with generation spans bytes 72-90 and is set only for
-                ' 131-byte records. The extra byte moves every later field one on, ending with
-                ' the manual flag at 129.
+                ' 131-byte records. The extra byte moves every later field one on; the previous
+                ' vehicle info also carries the VU generation at 129, so the manual flag is at 130.
                 moFullCardNumberAndGeneration = New FullCardNumberAndGeneration(ByteConverter.SubArray(myBuffer, 72, 19))
                 moCardExpiryDate = New TimeReal(ByteConverter.SubArray(myBuffer, 91, 4))
                 moCardInsertionTime = New TimeReal(ByteConverter.SubArray(myBuffer, 95, 4))
@@ -100,7 +100,7 @@ Private Sub Expand()
                 moCardWithdrawalTime = New TimeReal(ByteConverter.SubArray(myBuffer, 103, 4))
                 moVehicleOdometerValueAtWithdrawal = New OdometerShort(ByteConverter.SubArray(myBuffer, 107, 3))
                 moPreviousVehicleInfo = New PreviousVehicleInfo(ByteConverter.SubArray(myBuffer, 110, 19))
-                moManualInputFlag = New ManualInputFlag(ByteConverter.SubArray(myBuffer, 129, 1))
+                moManualInputFlag = New ManualInputFlag(ByteConverter.SubArray(myBuffer, 130, 1))
             End If
             meStatus = Enumerations.Status.Expanded
         End If
