@@ -140,9 +140,10 @@ Public Class VU
                             End Select
                         End If
                         ' This jumps over a recognised block so its contents are not taken for
-                        ' tags. For any other byte the length stays 0 and the scan advances
+                        ' tags, and Next adds the last byte, so the scan resumes at the byte after
+                        ' the block. For any other byte the length stays 0 and the scan advances
                         ' byte by byte.
-                        iPosition += iTrepLength
+                        If iTrepLength > 0 Then iPosition += iTrepLength - 1
                     Next
                     ' The second-generation path returns without setting VUTrepsOK, so the
                     ' status stays OK and every property read runs this path again.

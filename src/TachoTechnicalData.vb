@@ -382,6 +382,12 @@ Public Class VuIdentification
     End Property
 
     Private moVuGeneration As Generation
+    Public ReadOnly Property VuGeneration As Generation
+        Get
+            Expand()
+            Return moVuGeneration
+        End Get
+    End Property
 End Class
 
 ''' <summary>

@@ -81,4 +81,11 @@ Public Class VuPlaceDailyWorkPeriodRecord
         End Get
     End Property
 
+    Public ReadOnly Property FullCardNumberAndGeneration() As FullCardNumberAndGeneration
+        Get
+            Call Expand()
+            Return moFullCardNumberAndGeneration
+        End Get
+    End Property
+
 End Class

@@ -248,7 +248,8 @@ Public Class VuTests
   <Fact>
   Public Sub SecondGenerationDownloadIsReadDownToItsRecords()
     Dim oVu As VU = New Container(Join(Overview2(True), Activity2(T1, 4000), Activity2(T2, 4500), Events2(),
-                                       Join(Hex("76 24"), Arr(&H12, SpeedBlock), Sig2), Technical2(), D1D2)).VU
+                                       Join(Hex("76 24"), Arr(&H12, SpeedBlock), Sig2), Technical2(), D1D2,
+                                       Join(Hex("76 17 00 01"), T(T2), BigEndian(800000, 4)))).VU
     Assert.True(oVu.Generation2)
 
     Dim oOverview As Overview = oVu.Overview
@@ -274,6 +275,7 @@ Public Class VuTests
     Assert.Equal(1, oCard.ManualInputFlag.ToInt32())
     Assert.Equal(2, oDay.VuActivityDailyData.ActivityChangeData.Count)
     Assert.Equal(3, oDay.VuActivityDailyData.ActivityChangeData(2).CurrentActivity.ToInt32())
+    Assert.Equal(2, oDay.VuPlaceDailyWorkPeriodData.VuPlaceDailyWorkPeriodRecords(1).FullCardNumberAndGeneration.Generation.ToInt32())
     Dim oPlace As PlaceRecord = oDay.VuPlaceDailyWorkPeriodData.VuPlaceDailyWorkPeriodRecords(1).PlaceRecord
     Assert.Equal(1, oPlace.EntryTypeDailyWorkPeriod.ToInt32())
     Assert.Equal(52310, oPlace.GNSSPlaceRecord.Latitude)
@@ -302,6 +304,7 @@ Public Class VuTests
     Dim oTechnical As TechnicalData = oVu.TechnicalData
     Assert.Equal("e1-84 0001", oTechnical.VuIdentification.VuApprovalNumber.ToString().Trim())
     Assert.Equal(Utc(T2), oTechnical.VuIdentification.VuManufacturingDate.ToDate())
+    Assert.Equal(2, oTechnical.VuIdentification.VuGeneration.ToInt32())
     Assert.Equal("e1-42", oTechnical.SensorPaired.SensorApprovalNumber.ToString().Trim())
     Assert.Equal(Utc(T1), oTechnical.SensorPaired.SensorPairingDateFirst.ToDate())
     Assert.Equal(555UI, oTechnical.SensorExternalGNSS.SensorSerialNumber.SerialNumber)
@@ -309,7 +312,9 @@ Public Class VuTests
     Assert.Equal(1, oTechnical.VuCalibrationData.VuCalibrationRecords.Count)
     Assert.Equal(1001, oTechnical.VuCalibrationData.VuCalibrationRecords(1).NewOdometerValue.ToInt32())
 
+    ' Two additional blocks back to back after the last activity.
     Assert.Equal(Utc(T1), oVu.VuD1D2Status.VuD1D2StatusRecords(1).DateTimeOfStateChange.ToDate())
+    Assert.Equal(800000, oVu.VuExtraOdometer.VuOdometerData.VuOdometerRecords(1).OdometerValue.ToInt32())
   End Sub
 
   <Fact>
