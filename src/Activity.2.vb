@@ -304,7 +304,9 @@ Public Class Activity
         Dim lnData() As Byte
 
         Dim llValid As Boolean = False
-        If miTrepID = DigitalTREP.VuCardIWData Then
+        ' Every TrepID but VuTransferRecord was parsed by ExpandTrep22, so it is checked as the
+        ' second generation.
+        If miTrepID <> DigitalTREP.VuTransferRecord Then
             ' For a buffer of one byte or less, llValid stays False and the status becomes
             ' Signature_Error.
             If myBuffer.Length > 1 Then

@@ -237,6 +237,10 @@ End Class
 
 Public Class ECCSignature
     '* <summary>
+    '* European root certificate of the second generation, against which CheckVU and CheckCard check the member-state certificate.
+    '* </summary>
+    Private Const RootCertificate As String = "7F2181C97F4E81825F2901004208FD45432001FFFF015F4C07FF534D5244540D7F494E06092B240303020801010786410408C04E3926C8DE85544240CDE40DAB70D2B47E0F83762522D7B0B8543B9B29DC80E5C67B82A62D55E3483AB4B00A24C2A2566C3786797A1A052822AB4BF1F2925F2008FD45432001FFFF015F25045B21B0005F24049B8FAE805F374065C62AC13DED147FA8D1D11A8F5BF2CF9E95DB1B43D253B48B615B2FE70B3FD82AA8D33D27F0F4D7367C04903BBBE6375B643A19C5B83D19FC7485DB476C7067"
+    '* <summary>
     '* Signature.
     '* </summary>
     Private myBuffer As Byte()
@@ -365,7 +369,7 @@ Public Class ECCSignature
         Try
 
             '* Generate certificate as VU2 object.
-            Dim strCertificate As String = "7F2181C97F4E81825F2901004208FD45432001FFFF015F4C07FF534D5244540D7F494E06092B240303020801010786410408C04E3926C8DE85544240CDE40DAB70D2B47E0F83762522D7B0B8543B9B29DC80E5C67B82A62D55E3483AB4B00A24C2A2566C3786797A1A052822AB4BF1F2925F2008FD45432001FFFF015F25045B21B0005F24049B8FAE805F374065C62AC13DED147FA8D1D11A8F5BF2CF9E95DB1B43D253B48B615B2FE70B3FD82AA8D33D27F0F4D7367C04903BBBE6375B643A19C5B83D19FC7485DB476C7067"
+            Dim strCertificate As String = RootCertificate
             Dim VU2 As VU2 = New VU2(ByteConverter.FromHex(strCertificate))
             '* Get certificate data.
             Dim VUCert As ECCertificate = VU2.ParseECCertifikat()
@@ -410,11 +414,14 @@ Public Class ECCSignature
         '* Try...
         Try
 
-            Dim VU2 As VU2
+            Dim VU2 As VU2 = New VU2(ByteConverter.FromHex(RootCertificate))
+            Dim RootCert As ECCertificate = VU2.ParseECCertifikat()
             '* Set DataBuffer to decode/verify signature.
             VU2 = New VU2(MemberStateCertificate.Buffer)
             '* Get certificate data.
             Dim CardCert As ECCertificate = VU2.ParseECCertifikat()
+            '* Verify certificate of Card against the root.
+            bValid = VU2.VerifySignature(RootCert, CardCert.Signature, CardCert.SignData)
 
             If bValid Then
                 'Verify signature

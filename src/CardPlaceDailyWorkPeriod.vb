@@ -56,13 +56,17 @@ Public Class CardPlaceDailyWorkPeriod
             Dim iStep As Integer = 0
 
             If Me.mbGeneration2 Then
-                ' Generation 2 reads from offset 2 up to and including the newest record, with no
-                ' wraparound pass. With index 4, iPointer = 5*21+2 = 107, the limit is 105, and
-                ' records start at 2, 23, 44, 65 and 86.
+                ' Generation 2 ring, as in generation 1: the records after the newest come first,
+                ' then those from offset 2 up to and including the newest. With index 4, iPointer
+                ' = 5*21+2 = 107, the limit is 105, and the second loop reads 2, 23, 44, 65 and 86.
                 Dim iIndexMax As Integer = GARTENIA.Tacho.ByteConverter.ToInt32(GARTENIA.Tacho.ByteConverter.SubArray(myBuffer, 0, 2))
                 iStep = 21
                 iPointer = (iIndexMax + 1) * iStep + 2
 
+                For i As Integer = iPointer To Me.myBuffer.Length - iStep Step iStep
+                    Dim oPlaceRecord As New GARTENIA.Tacho.PlaceRecord(GARTENIA.Tacho.ByteConverter.SubArray(myBuffer, i, iStep))
+                    moPlaceRecords.Add(oPlaceRecord)
+                Next
                 For i As Integer = 2 To Math.Min(iPointer - 2, Me.myBuffer.Length - iStep) Step iStep
                     Dim oPlaceRecord As New GARTENIA.Tacho.PlaceRecord(GARTENIA.Tacho.ByteConverter.SubArray(myBuffer, i, iStep))
                     moPlaceRecords.Add(oPlaceRecord)

@@ -136,14 +136,14 @@ Public Class EventsAndFaults
                     If liOffset + 128 <= myBuffer.Length Then
                         moSignature = New Signature(ByteConverter.SubArray(myBuffer, liOffset, 128))
                     End If
+                    meStatus = Status.Expand
 
                 Else
 
+                    ' ExpandTrep23 sets Expand or Error_CorruptData itself.
                     ExpandTrep23()
 
                 End If
-
-                meStatus = Status.Expand
 
             Catch
                 meStatus = Status.Error_CorruptData
@@ -268,7 +268,8 @@ Public Class EventsAndFaults
         Dim lbData() As Byte
         Dim lbResult As Boolean = False
 
-        If miTrepID = DigitalTREP.VU_2ndGen Then
+        ' Every TrepID but VU_1_BlackBox was parsed by ExpandTrep23.
+        If miTrepID <> DigitalTREP.VU_1_BlackBox Then
 
             If myBuffer.Length > 1 Then
 

@@ -1258,10 +1258,10 @@ Public Class SealDataCard
                 '    SealIdentifier 	    8 Byte
                 '    CalibrationCountKey    2 Byte
 
-                For i As Integer = 2 To (iNrOfRecords + 1) * 11 + 1 Step 11
-                    ' Stops at the first record that would run past the buffer. With 57 bytes
-                    ' of seal data, offsets 2, 13, 24, 35 and 46 fit, so at most five records
-                    ' are read.
+                For i As Integer = 2 To iNrOfRecords * 11 + 1 Step 11
+                    ' One record per count, from offset 2. Stops at the first record that would
+                    ' run past the buffer. With 57 bytes of seal data, offsets 2, 13, 24, 35 and
+                    ' 46 fit, so at most five records are read.
                     If i + 11 > myBuffer.Length Then Exit For
                     Dim sealRecord As New SealRecord(ByteConverter.SubArray(myBuffer, i, 11))
                     moSealRecords.Add(sealRecord)

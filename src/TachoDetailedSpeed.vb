@@ -178,7 +178,8 @@ Public Class DetailedSpeed
         Else
             ' If the buffer has one byte or fewer, bResult stays False and the status ends as
             ' CheckFailed.
-            If miTrepID = Enumerations.DigitalTREP.DetailedSpeed Then
+            ' Every TrepID but DetailedSpeedGen1 was parsed by ExpandTrep24.
+            If miTrepID <> Enumerations.DigitalTREP.DetailedSpeedGen1 Then
                 'Signaturdaten bestimmen, wenn Signaturdaten vorhanden sind
                 If myBuffer.Length > 1 Then
                     mySignData = SubArray(myBuffer, miStartSignData, miLengthSignData - miStartSignData)

@@ -231,13 +231,14 @@ Public Class VU2
 			' With bRecordSet False, only the first record is taken.
 			If bRecordSet = False AndAlso byRecordCount > 0 Then byRecordCount = 1
 			' The data starts one byte early, so it begins with the last byte of the count
-			' field.
+			' field, and that one byte is added once to the records' length.
+			Dim iLead As Integer = 0
 			If oRecordType = Enumerations.RecordType.ServDescrByte Then
-				byRecordSize += 1
+				iLead = 1
 				i -= 1
 			End If
 			If byRecordCount >= 1 Then
-				aByte = ByteConverter.SubArray(myBuffer, CInt(i), byRecordSize * byRecordCount)
+				aByte = ByteConverter.SubArray(myBuffer, CInt(i), iLead + byRecordSize * byRecordCount)
 			End If
 		End If
 		Return aByte

@@ -33,8 +33,6 @@ Public Class VuD1D2Status
             meStatus = meStatus.NotValid
         End If
         moVuD1D2StatusRecords = Nothing
-        ' Expand never sets the signature here, so it stays Nothing unless it is assigned
-        ' through the setter. Check then reports NoSignature.
         moSignature = Nothing
     End Sub
 
@@ -42,12 +40,18 @@ Public Class VuD1D2Status
         If meStatus = meStatus.Valid Then
             moVuD1D2StatusRecords = New VuD1D2StatusRecords
             Dim o As VuD1D2StatusRecord
-            ' Records start after the 4-byte header, one for every 5 bytes. For example, a
-            ' 14-byte buffer gives records at offsets 4 and 9.
-            For i As Integer = 4 To myBuffer.Length - 1 Step 5
+            ' Records start after the 4-byte header, whose last 2 bytes count them, 5 bytes
+            ' each. For example, a count of 2 gives records at offsets 4 and 9.
+            Dim iEnd As Integer = 4 + ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, 2, 2)) * 5
+            For i As Integer = 4 To iEnd - 1 Step 5
                 o = New VuD1D2StatusRecord(ByteConverter.SubArray(myBuffer, i, 5))
                 moVuD1D2StatusRecords.Add(o)
             Next
+            ' The 128-byte signature follows the records. Without it the signature stays
+            ' Nothing and Check reports NoSignature.
+            If iEnd + 128 <= myBuffer.Length Then
+                moSignature = New Signature(ByteConverter.SubArray(myBuffer, iEnd, 128))
+            End If
             meStatus = meStatus.DataAvailable
         End If
     End Sub

@@ -70,15 +70,17 @@ Public Class VuDataBlockCounter
   End Sub
 
   ''' <summary>
-  ''' Expects a valid buffer to have been set; otherwise there is no decoded value to read.
+  ''' Without a valid buffer there is no decoded value: ToInt32 gives 0 and ToString Nothing.
   ''' </summary>
   Public Function ToInt32() As Integer
     Expand()
+    If moVuDataBlockCounter Is Nothing Then Return 0
     Return moVuDataBlockCounter.ToInt32
   End Function
 
   Public Overrides Function ToString() As String
     Expand()
+    If moVuDataBlockCounter Is Nothing Then Return Nothing
     Return moVuDataBlockCounter.ToString
   End Function
 

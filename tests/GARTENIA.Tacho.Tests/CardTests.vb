@@ -235,6 +235,17 @@ Public Class CardTests
       Assert.Equal(48100, .Item(2).GNSSPlaceRecord.Latitude)
       Assert.Equal(7100, .Item(1).GNSSPlaceRecord.VehicleOdometerValue.ToInt32())
     End With
+
+    ' A place ring that has wrapped: pointer 0, so the record in slot 1 is the older one and
+    ' comes first.
+    oCard = New Card(Block(&H506, 2, Join(BigEndian(0, 2),
+                                          Place(Day2.AddHours(6), 1, 7300), Gnss(Day2.AddHours(6), 48100, 11350),
+                                          Place(Day1.AddHours(6), 1, 7000), Gnss(Day1.AddHours(6), 48085, 11346))))
+    With oCard.CardPlaceDailyWorkPeriod.PlaceRecords
+      Assert.Equal(2, .Count)
+      Assert.Equal(7000, .Item(1).VehicleOdometerValue.ToInt32())
+      Assert.Equal(48100, .Item(2).GNSSPlaceRecord.Latitude)
+    End With
   End Sub
 
   <Fact>
@@ -280,12 +291,14 @@ Public Class CardTests
 
   <Fact>
   Public Sub SecondGenerationCalibrationRecordsAreReadInStoredOrder()
-    ' 178-byte records: the first-generation 105 bytes, then the GNSS and RCM serials and seal data.
+    ' 178-byte records: the first-generation 105 bytes, then the GNSS and RCM serials and seal data
+    ' (a 2-byte count and 11-byte seal records).
     Dim aFile As Byte() = Join(
       Block(&H2, 0, Icc()),
       Block(&H501, 2, Hex("02 01 00 03 06 00 28 00 04 00 02 00 08 00 01 00 02 00 02")),
       Block(&H50A, 2, Join(BigEndian(2, 2), BigEndian(1, 2),
-                           Calibration(&H1, "WDB0000000000ONE1", 1000), Serial(333, 8), Serial(444, 9), Fill(57),
+                           Calibration(&H1, "WDB0000000000ONE1", 1000), Serial(333, 8), Serial(444, 9),
+                           BigEndian(1, 2), Hex("0B"), Text("UNS0000777", 10), Fill(44),
                            Calibration(&H5, "WDB0000000000TWO2", 2000), Serial(555, 8), Serial(666, 9), Fill(57))))
 
     Dim oCard As New Card(aFile)
@@ -295,6 +308,9 @@ Public Class CardTests
       Assert.Equal(2, .Count)
       Assert.Equal("WDB0000000000ONE1", .Item(1).VehicleIdentificationNumber.ToString())
       Assert.Equal(333UI, .Item(1).SensorGNSSSerialNumber.SerialNumber)
+      ' One seal record in the record's seal data.
+      Assert.Equal(1, .Item(1).SealDataCard.SealRecords.Count)
+      Assert.Equal("S0000777", .Item(1).SealDataCard.SealRecords(1).ExtendedSerialIdentifier.SealIdentifier)
       Assert.Equal(&H5, .Item(2).CalibrationPurpose.ToInt32())
       Assert.Equal(666UI, .Item(2).RcmSerialNumber.SerialNumber)
     End With

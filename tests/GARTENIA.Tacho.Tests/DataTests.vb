@@ -20,6 +20,7 @@ Public Class DataTests
     Assert.True(oCardNumber.Status <= 0)
     Assert.Null(oCardNumber.ToString())
     Assert.Null(New CardControlActivityDataRecord(Fill(45)).ControlCardNumber)
+    Assert.Null(New VuDataBlockCounter(Hex("01")).ToString())
   End Sub
 
   <Fact>

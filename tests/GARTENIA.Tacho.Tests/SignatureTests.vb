@@ -18,6 +18,34 @@ Public Class SignatureTests
     Return Join(BigEndian(Tag, 2), {Id}, BigEndian(Data.Length, 2), Data)
   End Function
 
+  Private Shared Function NewBrainpoolP256r1Key() As Org.BouncyCastle.Crypto.AsymmetricCipherKeyPair
+    Dim oCurve = Org.BouncyCastle.Asn1.X9.ECNamedCurveTable.GetByName("brainpoolP256r1")
+    Dim oGenerator As New Org.BouncyCastle.Crypto.Generators.ECKeyPairGenerator()
+    oGenerator.Init(New BcParameters.ECKeyGenerationParameters(New BcParameters.ECDomainParameters(oCurve.Curve, oCurve.G, oCurve.N, oCurve.H),
+                                                             New Org.BouncyCastle.Security.SecureRandom()))
+    Return oGenerator.GenerateKeyPair()
+  End Function
+
+  ' r | s of an ECDSA signature over SHA-256, 32 bytes each.
+  Private Shared Function SignP256(ByVal Signer As Org.BouncyCastle.Crypto.AsymmetricCipherKeyPair, ByVal Data As Byte()) As Byte()
+    Dim oSigner As New Org.BouncyCastle.Crypto.Signers.ECDsaSigner()
+    oSigner.Init(True, Signer.Private)
+    Dim aRS = oSigner.GenerateSignature(SHA256.HashData(Data))
+    Return Join(Org.BouncyCastle.Utilities.BigIntegers.AsUnsignedByteArray(32, aRS(0)),
+                Org.BouncyCastle.Utilities.BigIntegers.AsUnsignedByteArray(32, aRS(1)))
+  End Function
+
+  ' A 204-byte certificate for Key, laid out as the European root, signed with Signer.
+  Private Shared Function CertificateP256(ByVal Key As Org.BouncyCastle.Crypto.AsymmetricCipherKeyPair, ByVal Signer As Org.BouncyCastle.Crypto.AsymmetricCipherKeyPair,
+                                         ByVal Car As String, ByVal Chr As String) As Byte()
+    Dim oPoint = CType(Key.Public, BcParameters.ECPublicKeyParameters).Q.Normalize()
+    Dim aBody As Byte() = Join(Hex("7F 4E 81 82 5F 29 01 00 42 08"), Hex(Car), Hex("5F 4C 07 FF 53 4D 52 44 54 0D"),
+                               Hex("7F 49 4E 06 09 2B 24 03 03 02 08 01 01 07 86 41 04"),
+                               oPoint.AffineXCoord.GetEncoded(), oPoint.AffineYCoord.GetEncoded(),
+                               Hex("5F 20 08"), Hex(Chr), Hex("5F 25 04 5B 21 B0 00 5F 24 04 9B 8F AE 80"))
+    Return Join(Hex("7F 21 81 C9"), aBody, Hex("5F 37 40"), SignP256(Signer, aBody))
+  End Function
+
   <Fact>
   Public Sub GetKeyRecoversTheKeyFromACertificateSignedWithTheCaKey()
     Using oRsa As RSA = RSA.Create(1024)
@@ -116,6 +144,40 @@ Public Class SignatureTests
     oOverview = New Overview(aData) With {.TrepID = DigitalTREP.TrepID_Overview}
     oOverview.Check(oOverview.MemberStateCertificate, oOverview.VUCertivicate)
     Assert.Equal(Enumerations.Status.NotCheckable, oOverview.Status)
+  End Sub
+
+  <Fact>
+  Public Sub CardChainNotIssuedByTheRootDoesNotVerify()
+    ' A member-state key that certifies itself and the card key, and data the card key signed:
+    ' every link holds but the first, so the chain stops at the root.
+    Dim oMemberState = NewBrainpoolP256r1Key()
+    Dim oCardKey = NewBrainpoolP256r1Key()
+    Dim aMemberState As Byte() = CertificateP256(oMemberState, oMemberState, "FD45432001FFFF01", "0D00000000000001")
+    Dim aCard As Byte() = CertificateP256(oCardKey, oMemberState, "0D00000000000001", "0D00000000000002")
+    Dim aData As Byte() = Join(Hex("01"), Fill(24, &H11))
+    Dim oSignature As New ECCSignature(SignP256(oCardKey, aData))
+    Assert.False(oSignature.CheckCard(aData, New Certificate(aMemberState), New Certificate(aCard)))
+  End Sub
+
+  <Fact>
+  Public Sub SecondGenerationBlocksWithoutTheirTrepIdAreCheckedAsSecondGeneration()
+    ' Each block is shorter than a first-generation signature, and its signature is not the
+    ' certificates', so the second-generation check ends it in its own failed state.
+    Dim aSignature As Byte() = Join(Hex("08 00 40 00 01"), Fill(64, &H5A))
+    ' Detailed speed with no speed blocks.
+    Dim oSpeed As New DetailedSpeed(Join(Hex("76 24 12 00 40 00 00"), aSignature))
+    oSpeed.Check(Nothing, Nothing)
+    Assert.Equal(Enumerations.Status.CheckFailed, oSpeed.Status)
+    ' One day's record arrays, read from the start of the buffer: date, odometer, then empty
+    ' card, activity, place, GNSS and specific-condition arrays.
+    Dim oDay As New Activity(Join(Hex("06 00 04 00 01 5F 5E 10 00 05 00 03 00 01 00 0F A0"),
+                                  Hex("0D 00 83 00 00 01 00 02 00 00 1C 00 28 00 00 16 00 3B 00 00 09 00 05 00 00"), aSignature))
+    oDay.Check(Nothing, Nothing)
+    Assert.Equal(Enumerations.Status.Signature_Error, oDay.Status)
+    ' Events and faults: empty fault, event, over-speeding and time-adjustment arrays.
+    Dim oEvents As New EventsAndFaults(Join(Hex("18 00 5A 00 00 15 00 5B 00 00 1A 00 09 00 00 1B 00 20 00 00 1E 00 63 00 00"), aSignature))
+    oEvents.Check(Nothing, Nothing)
+    Assert.Equal(Enumerations.Status.Check_ErrorSignatureInvalid, oEvents.Status)
   End Sub
 
 End Class

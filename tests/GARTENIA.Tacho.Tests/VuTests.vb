@@ -350,6 +350,24 @@ Public Class VuTests
     Assert.Equal(Enumerations.Status.BufferError, oOverview.VuDownloadablePeriod.Status)
     Assert.Equal(Enumerations.Status.ExpandError, oOverview.Status)
     Assert.Equal(0, oOverview.EndOffset)
+
+    ' Events: the file has no 76 23 block, so no array is found and the block is corrupt.
+    Dim oEvents As EventsAndFaults = oVu.EventsAndFaults
+    Assert.Equal(0, oEvents.EndOffset)
+    Assert.Equal(Enumerations.Status.Error_CorruptData, oEvents.Status)
+  End Sub
+
+  <Fact>
+  Public Sub ServiceDescriptionArrayIsTakenWholeFromTheLastCountByte()
+    Dim oVu2 As New VU2(Arr(&HF5, Hex("01 02 03"), Hex("04 05 06")))
+    Assert.Equal(Hex("02 01 02 03 04 05 06"), oVu2.GetDataFromRecordArray(Enumerations.RecordType.ServDescrByte, 0, True))
+  End Sub
+
+  <Fact>
+  Public Sub SignedD1D2StatusBlockKeepsItsSignatureOutOfTheRecords()
+    Dim oStatus As New VuD1D2Status(Join(D1D2, Sig1))
+    Assert.Equal(1, oStatus.VuD1D2StatusRecords.Count)
+    Assert.Equal(Sig1, oStatus.Signature.Buffer)
   End Sub
 
   <Fact>
