@@ -101,6 +101,7 @@ Public Class Activity
         moVuSpecificConditionData = Nothing
         moVuGNSSCDData = Nothing
         moSignature = Nothing
+        miEndOffset = 0
     End Sub
 
     Private Sub Expand()

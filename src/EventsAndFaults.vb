@@ -70,6 +70,7 @@ Public Class EventsAndFaults
         moVuOverSpeedingEventData = Nothing
         moVuTimeAdjustmentData = Nothing
         moSignature = Nothing
+        miEndOffset = 0
 
     End Sub
 

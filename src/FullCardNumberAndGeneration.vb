@@ -59,6 +59,10 @@ Public Class FullCardNumberAndGeneration
 			' -1 marks a wrong length, so Expand decodes nothing.
 			meStatus = CType(-1, Enumerations.Status)
 		End If
+		moCardType = Nothing
+		moCardIssuingMemberState = Nothing
+		moCardNumber = Nothing
+		moGeneration = Nothing
 	End Sub
 
 	''' <summary>Dekodiert die Daten aus dem internen Buffer, sofern noch nicht geschehen</summary>

@@ -600,6 +600,7 @@ Public Class Overview
         moVuCompanyLocksData = Nothing
         moVuControlActivityData = Nothing
         moSignature = Nothing
+        miEndOffset = 0
     End Sub
 
     Private Sub Expand()

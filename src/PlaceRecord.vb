@@ -52,6 +52,7 @@ Public Class PlaceRecord
         moDailyWorkPeriodCountry = Nothing
         moDailyWorkPeriodRegion = Nothing
         moVehicleOdometerValue = Nothing
+        moGNSSPlaceRecord = Nothing
     End Sub
 
     Private Overloads Sub Expand()

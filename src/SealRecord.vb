@@ -51,6 +51,8 @@ Public Class SealRecord
             Me.myBuffer = Nothing
             meStatus = Tacho.Status.InvalidLength
         End If
+        Me.moType = Nothing
+        Me.moExtendedSerialIdentifier = Nothing
     End Sub
 
     Private Sub Expand()

@@ -64,6 +64,7 @@ Public Class DetailedSpeed
         End If
         moVuDetailedSpeedData = Nothing
         moSignature = Nothing
+        miEndOffset = 0
     End Sub
 
     ''' <summary>

@@ -65,7 +65,9 @@ Public Class TechnicalData
         moVuIdentification = Nothing
         moSensorPaired = Nothing
         moVuCalibrationData = Nothing
+        moSensorExternalGNSS = Nothing
         moSignature = Nothing
+        miEndOffset = 0
     End Sub
 
     ''' <summary>

@@ -69,7 +69,7 @@ Public Class VehicleRegistrationNumber
   Public Overrides Function ToString() As String
     If meStatus > Enumerations.Status.Unknown Then
       ' Null characters are removed and surrounding spaces trimmed.
-      Return Functions.GetString(myBuffer(0), ByteConverter.SubArray(myBuffer, 1, 13)).Replace(ControlChars.NullChar, "").Trim
+      Return Functions.GetString(myBuffer(0), ByteConverter.SubArray(myBuffer, 1, myBuffer.Length - 1)).Replace(ControlChars.NullChar, "").Trim
     Else
       Return Nothing
     End If

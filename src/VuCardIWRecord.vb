@@ -58,6 +58,7 @@ End If
         ' Cached fields are dropped so Expand parses the new buffer on the next read.
         moCardHolderName = Nothing
         moFullCardNumber = Nothing
+        moFullCardNumberAndGeneration = Nothing
         moCardExpiryDate = Nothing
         moCardInsertionTime = Nothing
         moVehicleOdometerValueAtInsertion = Nothing

@@ -389,6 +389,10 @@ Public Class VuEventRecord
         moCardNumberCodriverSlotEnd = Nothing
         moSimilarEventsNumber = Nothing
         moManufacturerSpecificEventFaultData = Nothing
+        moCardNumberAndGenDriverSlotBegin = Nothing
+        moCardNumberAndGenCodriverSlotBegin = Nothing
+        moCardNumberAndGenDriverSlotEnd = Nothing
+        moCardNumberAndGenCodriverSlotEnd = Nothing
 
     End Sub
     Private Sub Expand()
@@ -1082,6 +1086,7 @@ Public Class VuTimeAdjustmentRecord
         moWorkshopName = Nothing
         moWorkshopAddress = Nothing
         moWorkshopCardNumber = Nothing
+        moWorkshopCardNumberAndGeneration = Nothing
     End Sub
     Private Sub Expand()
         If meStatus = Enumerations.Status.Set Then

@@ -50,10 +50,10 @@ Public Class VuQuarterSpeed
             Position = 2
             ' The count is a single byte. Two blocks give 1+970=971 bytes, so the signature
             ' starts at 973 and the full buffer is 1101 bytes.
-            RecordNumber = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, Position, 1))
+            RecordNumber = If(myBuffer.Length > Position, ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, Position, 1)), -1)
             RecordSize = 1 + (RecordNumber * 485)
-            ' A count larger than the remaining bytes marks the block Bad, with no data and no
-            ' signature.
+            ' A count larger than the remaining bytes, or a buffer too short to hold the count,
+            ' marks the block Bad, with no data and no signature.
             If RecordNumber < 0 OrElse RecordSize > myBuffer.Length - Position Then
                 meStatus = Enumerations.Status.Bad
                 Exit Sub
