@@ -1,509 +1,333 @@
-' CLASS: CompanyActivityData
-' ----   --------------------
-Public Class CompanyActivityData
-  Inherits GARTENIA.Tacho.TachoSignature
-  ''' <summary>
-  ''' Holds a company activity block: two leading bytes with a record index, then fixed 46-byte
-  ''' records. The records are parsed only on first access.
-  ''' </summary>
-  Private moCompanyActivityRecords As CompanyActivityRecords
+Imports GARTENIA.Tacho.Enumerations
 
-  ' CompanyActivityData Sub New
-  ' ------------------- --------
-  Public Sub New()
-    ' Status stays Unknown here, so Expand does nothing until a buffer is assigned.
-    myBuffer = Nothing
-    meStatus = Enumerations.Status.Unknown
-  End Sub
 
-  ' CompanyActivityData Sub New
-  ' ------------------- --------
-  Public Sub New(ByVal Buffer As Byte())
-    SetBuffer(Buffer)
-  End Sub
+''' <summary>
+''' Represents the data of the Tachograph.
+''' Tachograph Card / VuTransferRecord / VuActivities:
+'''   1 * VuActivityDailyRecord + 1 * VuPlaceDailyWorkPeriodData + 1 * VuGNSSCDData + 1 * VuSpecificConditionData + 0 - 280 * VuCardIWData
+''' </summary>
+''' <remarks></remarks>
+Public Class Activity
+    Inherits TachoSignature
 
-  ' Buffer Property
-  ' ------ --------
-  Public Overloads Property Buffer() As Byte()
-    Get
-      Return Me.myBuffer
-    End Get
-    Set(ByVal Value As Byte())
-      SetBuffer(Value)
-    End Set
-  End Property
+    Private moDateOfDayDownloaded As TimeReal
+    Private moOdometerValueMidnight As OdometerShort
+    Private moVuCardIWData As VuCardIWData
+    Private moVuActivityDailyData As VuActivityDailyData
+    Private moVuPlaceDailyWorkPeriodData As VuPlaceDailyWorkPeriodData
+    Private moVuGNSSCDData As VuGNSSCDData
+    Private moVuSpecificConditionData As VuSpecificConditionData
+    ''' <summary>
+    ''' Offset in the buffer where the signed data starts; it is set only by ExpandTrep22.
+    ''' </summary>
+    Private miStartSignData As Integer = 0
+    ''' <summary>
+    ''' Holds the offset just after the last signed block, not a length. Check uses the
+    ''' difference from miStartSignData as the signed length.
+    ''' </summary>
+    Private miLengthSignData As Integer = 0
+    ''' <summary>
+    ''' Set only after a successful ExpandTrep22; it stays 0 on the VuTransferRecord path.
+    ''' </summary>
+    Private miEndOffset As Integer = 0
 
-  ' CompanyActivityData SetBuffer
-  ' ------------------- ----------
-  Private Sub SetBuffer(ByVal Buffer As Byte())
-    ' Buffer must not be Nothing, since .Length would throw. Any non-empty array is accepted
-    ' without checking that it fits the 46-byte record grid.
-    If Buffer.Length > 0 Then
-      myBuffer = Buffer
-      meStatus = Enumerations.Status.Initialized
-    Else
-      myBuffer = Nothing
-      meStatus = Enumerations.Status.ErrorInitial
-    End If
-    ' Dropping the parsed records and the signature makes Expand parse the new bytes. A
-    ' Signature must be assigned again after every buffer change.
-    moCompanyActivityRecords = Nothing
-    moSignature = Nothing
-  End Sub
+    Public Sub New()
+        myBuffer = Nothing
+        meStatus = Enumerations.Status.Null_Byte_Array
+    End Sub
 
-  ' CompanyActivityData Expand
-  ' ------------------- ------
-  Private Sub Expand()
-    Dim N As Integer, M As Integer, X As Integer
-    Dim moCompanyActivityRecord As CompanyActivityRecord
-    If meStatus = Enumerations.Status.Initialized Then
-      moCompanyActivityRecords = New CompanyActivityRecords
-      ' The records are treated as a ring, and N is the offset just past the record at the
-      ' stored index. Example: index 3 gives (3 + 1) * 46 + 2 = 186.
-      N = (ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, 0, 2)) + 1) * 46 + 2
-      ' An offset outside the buffer falls back to the end of the last whole record. Example:
-      ' 232 bytes gives 2 + 5 * 46 = 232, so the first loop adds nothing and all records come in
-      ' stored order.
-      If N < 2 OrElse N > myBuffer.Length Then
-        N = 2 + ((myBuffer.Length - 2) \ 46) * 46
-      End If
-      M = N
-      ' Records from N to the end are added first, then those from offset 2 up to N. With 232
-      ' bytes and N = 186 the order is record 4, then records 0 to 3, so the record at the
-      ' stored index ends up last.
-      For X = M To myBuffer.Length - 1 Step 46
-        moCompanyActivityRecord = New CompanyActivityRecord(ByteConverter.SubArray(myBuffer, X, 46))
-        moCompanyActivityRecords.Add(moCompanyActivityRecord)
-      Next X
-      For X = 2 To N - 1 Step 46
-        moCompanyActivityRecord = New CompanyActivityRecord(ByteConverter.SubArray(myBuffer, X, 46))
-        moCompanyActivityRecords.Add(moCompanyActivityRecord)
-      Next X
-      ' From here on Expand is a no-op, so the records are built once per buffer.
-      meStatus = Enumerations.Status.Expandet
-    End If
-  End Sub
+    Public Sub New(ByVal Buffer() As Byte)
+        SetBuffer(Buffer)
+    End Sub
 
-  ' CompanyActivityData CompanyActivityRecords
-  ' ------------------- -----------------------
-  Public ReadOnly Property CompanyActivityRecords _
-         As CompanyActivityRecords
-    Get
-      ' Returns Nothing when the buffer was empty, because Expand only builds the collection
-      ' while the status is Initialized.
-      Expand()
-      Return moCompanyActivityRecords
-    End Get
-  End Property
+    Public Property Buffer() As Byte()
+        Get
+            Return myBuffer
+        End Get
 
-  ' CompanyActivityData Signature
-  ' ------------------- ---------------------
-  Public Overrides Property Signature() As Signature
-    Get
-      Return moSignature
-    End Get
-    Set(ByVal Value As Signature)
-      moSignature = Value
-    End Set
-  End Property
+        Set(ByVal Value() As Byte)
+            SetBuffer(Value)
+        End Set
+    End Property
 
-  ' CompanyActivityData Check
-  ' ------------------- ------
-  Public Overrides Sub Check(MemberStateCertificate _
-                             As Certificate, EquipmentCertificate _
-                                             As Certificate)
-    Dim bOk As Boolean
-    ' Records are parsed first because the status set below is no longer Initialized, and after
-    ' Check they could not be expanded.
-    Expand()
-    ' A missing signature leaves the records parsed but marks the block ErrorNoSignature.
-    If moSignature Is Nothing Then
-      meStatus = Enumerations.Status.ErrorNoSignature
-      Exit Sub
-    Else
-      bOk = False
-      ' Member-state certificates longer than 194 bytes are verified with Check2Gen, shorter
-      ' ones with Check. The whole buffer, including the two index bytes, is passed as the
-      ' signed data.
-      If MemberStateCertificate.Buffer.Length > 194 Then
-        bOk = moSignature.Check2Gen(myBuffer, _
-                                    MemberStateCertificate, _
-                                    EquipmentCertificate)
-      Else
-        bOk = moSignature.Check(myBuffer, _
-                                MemberStateCertificate, _
-                                EquipmentCertificate)
-      End If
-      If bOk Then
-        meStatus = Enumerations.Status.OK
-      Else
-        meStatus = Enumerations.Status.ErrorInvalidSignature
-      End If
-    End If
-  End Sub
-End Class
+    ''' <summary>
+    ''' Gets or sets the TREP ID. Is set automatically in the Activities class.
+    ''' </summary>
+    ''' <value></value>
+    ''' <returns></returns>
+    ''' <remarks></remarks>
+    Public Property TrepID() As DigitalTREP
+        Get
+            Return miTrepID
+        End Get
 
-' CLASS: CompanyActivityRecords
-' ----   ----------------------
-Public Class CompanyActivityRecords
-  ''' <summary>
-  ''' Microsoft.VisualBasic.Collection is 1-based: Item(1) is the first record added and index 0
-  ''' is out of range.
-  ''' </summary>
-  Private moCompanyActivityRecords As _
-          New Microsoft.VisualBasic.Collection()
+        Set(ByVal Value As DigitalTREP)
+            miTrepID = Value
+        End Set
+    End Property
 
-  ' Add
-  ' ---
-  Public Sub Add(ByVal CompanyActivityRecord As CompanyActivityRecord)
-    moCompanyActivityRecords.Add(CompanyActivityRecord)
-  End Sub
+    ''' <summary>
+    ''' Gets the end offset of the VuTransferRecord in the blob file.
+    ''' After Expand() is executed.
+    ''' </summary>
+    ''' <value></value>
+    ''' <returns></returns>
+    ''' <remarks></remarks>
+    Public ReadOnly Property EndOffset() As Integer
+        Get
+            Expand()
+            EndOffset = miEndOffset
+        End Get
+    End Property
 
-  ' Count
-  ' -----
-  Public ReadOnly Property Count() As Integer
-    Get
-      Return moCompanyActivityRecords.Count
-    End Get
-  End Property
+    ''' <summary>
+    ''' Only emptiness is checked here. All parsed parts, including the signature, are cleared
+    ''' so the next read parses again.
+    ''' </summary>
+    Private Sub SetBuffer(ByVal Buffer() As Byte)
+        If (Buffer.Length > 0) Then
+            myBuffer = Buffer
+            meStatus = Enumerations.Status.Valid_Data_Set
+        Else
+            myBuffer = Nothing
+            meStatus = Enumerations.Status.Invalid_Buffer
+        End If
 
-  ' CompanyActivityRecord
-  ' ---------------------
-  Default Public ReadOnly Property Item(ByVal Index As Integer) _
-         As CompanyActivityRecord
-    Get
-      Return CType(moCompanyActivityRecords(Index),  _
-                           CompanyActivityRecord)
-    End Get
-  End Property
-End Class
+        moDateOfDayDownloaded = Nothing
+        moOdometerValueMidnight = Nothing
+        moVuCardIWData = Nothing
+        moVuActivityDailyData = Nothing
+        moVuPlaceDailyWorkPeriodData = Nothing
+        moVuSpecificConditionData = Nothing
+        moVuGNSSCDData = Nothing
+        moSignature = Nothing
+        miEndOffset = 0
+    End Sub
 
-' CLASS: CompanyActivityRecord
-' ----   ---------------------
-Public Class CompanyActivityRecord
-  ''' <summary>
-  ''' One 46-byte record: type 1, time 4, card number 18, vehicle registration 15, download period
-  ''' begin 4 and end 4 bytes.
-  ''' </summary>
-  Private myBuffer As Byte()
-  Private meStatus As Enumerations.Status
-  Private moCompanyActivityType As CompanyActivityType
-  Private moCompanyActivityTime As TimeReal
-  Private moCardNumberInformation As FullCardNumber
-  Private moVehicleRegistrationInformation As VehicleRegistrationIdentification
-  Private moDownloadPeriodBegin As TimeReal
-  Private moDownloadPeriodEnd As TimeReal
+    Private Sub Expand()
+        If (meStatus = Enumerations.Status.Valid_Data_Set) Then
+            ' A VuTransferRecord has a fixed layout read by offsets. Every other TrepID goes
+            ' through the record-array parser in ExpandTrep22.
+            If miTrepID = DigitalTREP.VuTransferRecord Then
+                ' Parsing starts after a 2-byte prefix, which Check also leaves out of the
+                ' signed data.
+                Dim liOffset As Integer = 2
+                Try
+                    moDateOfDayDownloaded = New TimeReal(ByteConverter.SubArray(myBuffer, liOffset, 4))
+                    liOffset += 4
+                    moOdometerValueMidnight = New OdometerShort(ByteConverter.SubArray(myBuffer, liOffset, 3))
+                    liOffset += 3
 
-  ' CompanyActivityRecord Sub New
-  ' --------------------- ---------
-  Public Sub New()
-    myBuffer = Nothing
-    meStatus = Enumerations.Status.Unknown
-  End Sub
+                    ' Each block starts with its own count, and its length includes the count
+                    ' bytes, e.g. 3 card records give 2 + 3 * 129 = 389 bytes.
+                    Dim liNumberOfIWRecords As Integer = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, liOffset, 2))
+                    Dim liLength As Integer = 2 + (liNumberOfIWRecords * 129)
+                    ' The slice passed on keeps the 2-byte count; VuCardIWData starts its
+                    ' records at offset 2.
+                    moVuCardIWData = New VuCardIWData(ByteConverter.SubArray(myBuffer, liOffset, liLength))
+                    liOffset += liLength
 
-  ' CompanyActivityRecord Sub New
-  ' --------------------- ---------
-  Public Sub New(ByVal Buffer As Byte())
-    SetBuffer(Buffer)
-  End Sub
+                    liNumberOfIWRecords = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, liOffset, 2))
+                    ' Activity changes take 2 bytes each, e.g. 10 changes make 2 + 10 * 2 = 22
+                    ' bytes.
+                    liLength = 2 + (liNumberOfIWRecords * 2)
+                    moVuActivityDailyData = New VuActivityDailyData(ByteConverter.SubArray(myBuffer, liOffset, liLength))
+                    liOffset += liLength
 
-  ' CompanyActivityRecord Buffer
-  ' --------------------- ------
-  Public Property Buffer() As Byte()
-    Get
-      Return myBuffer
-    End Get
-    Set(ByVal Value As Byte())
-      SetBuffer(Value)
-    End Set
-  End Property
+                    ' Place records have a 1-byte count and take 28 bytes each.
+                    liNumberOfIWRecords = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, liOffset, 1))
+                    liLength = 1 + (liNumberOfIWRecords * 28)
+                    moVuPlaceDailyWorkPeriodData = New VuPlaceDailyWorkPeriodData(ByteConverter.SubArray(myBuffer, liOffset, liLength))
+                    liOffset += liLength
 
-  ' CompanyActivityRecord Status
-  ' --------------------- ------
-  Public ReadOnly Property Status() As Enumerations.Status
-    Get
-      Return meStatus
-    End Get
-  End Property
+                    ' Specific conditions have a 2-byte count and take 5 bytes each.
+                    liNumberOfIWRecords = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, liOffset, 2))
+                    liLength = 2 + (liNumberOfIWRecords * 5)
+                    moVuSpecificConditionData = New VuSpecificConditionData(ByteConverter.SubArray(myBuffer, liOffset, liLength))
+                    liOffset += liLength
 
-  ' CompanyActivityRecord SetBuffer
-  ' --------------------- ------------
-  Private Sub SetBuffer(ByVal Buffer As Byte())
-    ' Any length other than 46 gives ErrorInitial, and every property then returns Nothing.
-    If Buffer.Length = 46 Then
-      myBuffer = Buffer
-      meStatus = Enumerations.Status.Initialized
-    Else
-      myBuffer = Nothing
-      meStatus = Enumerations.Status.ErrorInitial
-    End If
-    ' Clearing the parsed fields makes the next property access parse the new buffer.
-    moCompanyActivityType = Nothing
-    moCompanyActivityTime = Nothing
-    moCardNumberInformation = Nothing
-    moVehicleRegistrationInformation = Nothing
-    moDownloadPeriodBegin = Nothing
-    moDownloadPeriodEnd = Nothing
+                    ' The 128-byte signature is taken only if that many bytes remain.
+                    ' Otherwise Signature stays Nothing and Check reports
+                    ' Verify_No_Signature_Exists.
+                    If (liOffset + 128) <= myBuffer.Length Then
+                        moSignature = New Signature(ByteConverter.SubArray(myBuffer, liOffset, 128))
+                    End If
 
-  End Sub
+                    meStatus = Enumerations.Status.Expanded
+                Catch ex As Exception
+                    ' Any exception while parsing sets Validation_Error. Parts built before
+                    ' the failure stay set, and Expand will not run again for this buffer.
+                    meStatus = Enumerations.Status.Validation_Error
+                End Try
+            Else
+                ExpandTrep22()
+            End If
+        End If
+    End Sub
 
-  ' CompanyActivityRecord Expand
-  ' --------------------- --------
-  Private Sub Expand()
-    If meStatus = Enumerations.Status.Initialized Then
-      ' Each offset is the previous offset plus its length: 0+1=1, 1+4=5, 5+18=23, 23+15=38,
-      ' 38+4=42, 42+4=46.
-      moCompanyActivityType = _
-        New CompanyActivityType(ByteConverter.SubArray(myBuffer, 0, 1))
-      moCompanyActivityTime = _
-        New TimeReal(ByteConverter.SubArray(myBuffer, 1, 4))
-      moCardNumberInformation = _
-        New FullCardNumber(ByteConverter.SubArray(myBuffer, 5, 18))
-      moVehicleRegistrationInformation = _
-        New VehicleRegistrationIdentification(ByteConverter.SubArray _
-                                              (myBuffer, 23, 15))
-      moDownloadPeriodBegin = _
-        New TimeReal(ByteConverter.SubArray(myBuffer, 38, 4))
-      moDownloadPeriodEnd = _
-        New TimeReal(ByteConverter.SubArray(myBuffer, 42, 4))
-      meStatus = Enumerations.Status.Expandet
-    End If
-  End Sub
+    Private Sub ExpandTrep22()
+        Dim liOffset As Integer = 0
+        ' VU2 works on the same buffer, so every offset it returns is a position in myBuffer.
+        Dim loVU2 As VU2 = New VU2(myBuffer)
+        Dim lnData() As Byte = Nothing
 
-  ' CompanyActivityRecord CompanyActivityType
-  ' --------------------- --------------------
-  Public ReadOnly Property CompanyActivityType() As CompanyActivityType
-    Get
-      Expand()
-      Return moCompanyActivityType
-    End Get
-  End Property
+        Try
+            ' The signed data begins at the date-of-day-downloaded record.
+            liOffset = loVU2.FindTrepOffset(miTrepID, RecordType.EF_Date_Of_Day_Downloaded)
+            miStartSignData = liOffset
+            ' Each call reads the record array of the given type at liOffset, puts its data
+            ' into lnData and returns the offset after it.
+            liOffset = loVU2.GetDataFromRecordArray(RecordType.EF_Date_Of_Day_Downloaded, liOffset, False, lnData)
+            moDateOfDayDownloaded = New TimeReal(lnData)
 
-  ' CompanyActivityRecord CompanyActivityTime
-  ' --------------------- --------------------
-  Public ReadOnly Property CompanyActivityTime() As TimeReal
-    Get
-      Expand()
-      Return moCompanyActivityTime
-    End Get
-  End Property
+            liOffset = loVU2.GetDataFromRecordArray(RecordType.EF_Km_Driver, liOffset, False, lnData)
+            moOdometerValueMidnight = New OdometerShort(lnData)
 
-  ' CompanyActivityRecord CardNumberInformation
-  ' --------------------- ---------------------
-  Public ReadOnly Property CardNumberInformation() As FullCardNumber
-    Get
-      Expand()
-      Return moCardNumberInformation
-    End Get
-  End Property
+            liOffset = loVU2.GetDataFromRecordArray(RecordType.VuCardIWData, liOffset, True, lnData)
+            moVuCardIWData = New VuCardIWData(lnData)
+            ' VuCardIWData uses its 131-byte record layout only when this TrepID equals
+            ' DigitalTREP.VuCardIWData.
+            moVuCardIWData.TrepID = miTrepID
 
-  ' CompanyActivityRecord VehicleRegistrationInformation
-  ' --------------------- ------------------------------
-  Public ReadOnly Property VehicleRegistrationInformation() _
-         As VehicleRegistrationIdentification
-    Get
-      Expand()
-      Return moVehicleRegistrationInformation
-    End Get
-  End Property
+            liOffset = loVU2.GetDataFromRecordArray(RecordType.VuActivityDailyData, liOffset, True, lnData)
+            moVuActivityDailyData = New VuActivityDailyData(lnData)
+            moVuActivityDailyData.TrepID = miTrepID
 
-  ' CompanyActivityRecord DownloadPeriodBegin
-  ' --------------------- -------------------
-  Public ReadOnly Property DownloadPeriodBegin() As TimeReal
-    Get
-      Expand()
-      Return moDownloadPeriodBegin
-    End Get
-  End Property
+            liOffset = loVU2.GetDataFromRecordArray(RecordType.VuPlaceDailyWorkPeriodData, liOffset, True, lnData)
+            moVuPlaceDailyWorkPeriodData = New VuPlaceDailyWorkPeriodData(lnData)
+            moVuPlaceDailyWorkPeriodData.TrepID = miTrepID
 
-  ' CompanyActivityRecord DownloadPeriodEnd
-  ' --------------------- -------------------
-  Public ReadOnly Property DownloadPeriodEnd() As TimeReal
-    Get
-      Expand()
-      Return moDownloadPeriodEnd
-    End Get
-  End Property
+            liOffset = loVU2.GetDataFromRecordArray(RecordType.VuGNSSCDData, liOffset, True, lnData)
+            moVuGNSSCDData = New VuGNSSCDData(lnData)
 
-End Class
+            liOffset = loVU2.GetDataFromRecordArray(RecordType.VuSpecificConditionData, liOffset, True, lnData)
+            moVuSpecificConditionData = New VuSpecificConditionData(lnData)
+            moVuSpecificConditionData.TrepID = miTrepID
 
-' CLASS: ControlActivityRecords
-' ----   ----------------------
-Public Class ControlActivityRecords
-  ''' <summary>
-  ''' Uses the same 1-based Collection as CompanyActivityRecords, so index 0 is out of range.
-  ''' </summary>
-  Private moControlActivityRecords As _
-          New Microsoft.VisualBasic.Collection()
+            ' The signed range ends here, after the specific conditions and before the
+            ' signature record.
+            miLengthSignData = liOffset
+            ' An empty or reversed range leaves nothing to verify. The status stays
+            ' Validation_Error, so Expand does not run again.
+            If (miLengthSignData - miStartSignData) <= 0 Then
+                meStatus = Enumerations.Status.Validation_Error
+                Exit Sub
+            End If
 
-  ' Add
-  ' ---
-  Public Sub Add(ByVal ControlActivityRecord As ControlActivityRecord)
-    moControlActivityRecords.Add(ControlActivityRecord)
-  End Sub
+            ' Sign. der VuTransferRecord
+            liOffset = loVU2.GetDataFromRecordArray(RecordType.VuSignature, liOffset, False, lnData)
 
-  ' Count
-  ' -----
-  Public ReadOnly Property Count() As Integer
-    Get
-      Return moControlActivityRecords.Count
-    End Get
-  End Property
+            ' Es sind nicht alle VuTransferRecord signiert, daher ohne Signature weiter
+            If Not lnData Is Nothing Then
+                moSignature = New Signature(lnData)
+            End If
+            meStatus = Enumerations.Status.Expanded
+            ' Points just past the signature record array, and is set only when parsing
+            ' succeeded.
+            miEndOffset = liOffset
+        Catch ex As Exception
+            meStatus = Enumerations.Status.Validation_Error
+        End Try
+    End Sub
 
-  ' ControlActivityRecord
-  ' ---------------------
-  Default Public ReadOnly Property Item(ByVal Index As Integer) _
-         As ControlActivityRecord
-    Get
-      Return CType(moControlActivityRecords(Index),  _
-                           ControlActivityRecord)
-    End Get
-  End Property
-End Class
+    Public ReadOnly Property TimeReal() As TimeReal
+        Get
+            Expand()
+            TimeReal = moDateOfDayDownloaded
+        End Get
+    End Property
 
-' CLASS: ControlActivityRecord
-' ----   ---------------------
-Public Class ControlActivityRecord
-  ''' <summary>
-  ''' One record with the same 46-byte layout and offsets as CompanyActivityRecord.
-  ''' </summary>
-  Private myBuffer As Byte()
-  Private meStatus As Enumerations.Status
-  Private moControlType As ControlType
-  Private moControlTime As TimeReal
-  Private moControlledCardNumber As FullCardNumber
-  Private moControlledVehicleRegistration _
-          As VehicleRegistrationIdentification
-  Private moControlDownloadPeriodBegin As TimeReal
-  Private moControlDownloadPeriodEnd As TimeReal
+    Public ReadOnly Property OdometerValueMidnight() As OdometerShort
+        Get
+            Expand()
+            OdometerValueMidnight = moOdometerValueMidnight
+        End Get
+    End Property
 
-  ' ControlActivityRecord Sub New
-  ' --------------------- ---------
-  Public Sub New()
-    myBuffer = Nothing
-    meStatus = Enumerations.Status.Unknown
-  End Sub
+    Public ReadOnly Property VuCardIWData() As VuCardIWData
+        Get
+            Expand()
+            VuCardIWData = moVuCardIWData
+        End Get
+    End Property
 
-  ' ControlActivityRecord Sub New
-  ' --------------------- ---------
-  Public Sub New(ByVal Buffer As Byte())
-    SetBuffer(Buffer)
-  End Sub
+    Public ReadOnly Property VuActivityDailyData() As VuActivityDailyData
+        Get
+            Expand()
+            VuActivityDailyData = moVuActivityDailyData
+        End Get
+    End Property
 
-  ' ControlActivityRecord Buffer
-  ' --------------------- ------
-  Public Property Buffer() As Byte()
-    Get
-      Return Me.myBuffer
-    End Get
-    Set(ByVal Value As Byte())
-      SetBuffer(Value)
-    End Set
-  End Property
+    Public ReadOnly Property VuPlaceDailyWorkPeriodData() As VuPlaceDailyWorkPeriodData
+        Get
+            Expand()
+            VuPlaceDailyWorkPeriodData = moVuPlaceDailyWorkPeriodData
+        End Get
+    End Property
 
-  ' ControlActivityRecord Status
-  ' --------------------- ------
-  Public ReadOnly Property Status() As Enumerations.Status
-    Get
-      Return meStatus
-    End Get
-  End Property
+    Public ReadOnly Property VuGNSSCDData() As VuGNSSCDData
+        Get
+            Expand()
+            VuGNSSCDData = moVuGNSSCDData
+        End Get
+    End Property
 
-  ' ControlActivityRecord SetBuffer
-  ' --------------------- ------------
-  Private Sub SetBuffer(ByVal Buffer As Byte())
-    ' Only an exact 46-byte array is accepted; with any other length all properties return
-    ' Nothing.
-    If Buffer.Length = 46 Then
-      myBuffer = Buffer
-      meStatus = Enumerations.Status.Initialized
-    Else
-      myBuffer = Nothing
-      meStatus = Enumerations.Status.ErrorInitial
-    End If
-    moControlType = Nothing
-    moControlTime = Nothing
-    moControlledCardNumber = Nothing
-    moControlledVehicleRegistration = Nothing
-    moControlDownloadPeriodBegin = Nothing
-    moControlDownloadPeriodEnd = Nothing
+    Public ReadOnly Property VuSpecificConditionData() As VuSpecificConditionData
+        Get
+            Expand()
+            VuSpecificConditionData = moVuSpecificConditionData
+        End Get
+    End Property
 
-  End Sub
+    Public Overrides Property Signature() As Tacho.Signature
+        Get
+            Expand()
+            Signature = MyBase.Signature
+        End Get
 
-  ' ControlActivityRecord Expand
-  ' --------------------- --------
-  Private Sub Expand()
-    If meStatus = Enumerations.Status.Initialized Then
-      moControlType = _
-        New ControlType(ByteConverter.SubArray(myBuffer, 0, 1))
-      moControlTime = _
-        New TimeReal(ByteConverter.SubArray(myBuffer, 1, 4))
-      moControlledCardNumber = _
-        New FullCardNumber(ByteConverter.SubArray(myBuffer, 5, 18))
-      moControlledVehicleRegistration = _
-        New VehicleRegistrationIdentification(ByteConverter.SubArray _
-                                              (myBuffer, 23, 15))
-      moControlDownloadPeriodBegin = _
-        New TimeReal(ByteConverter.SubArray(myBuffer, 38, 4))
-      moControlDownloadPeriodEnd = _
-        New TimeReal(ByteConverter.SubArray(myBuffer, 42, 4))
-      meStatus = Enumerations.Status.Expandet
-    End If
-  End Sub
+        Set(ByVal Value As Tacho.Signature)
+            moSignature = Value
+        End Set
+    End Property
 
-  ' ControlActivityRecord ControlType
-  ' --------------------- -------------------
-  Public ReadOnly Property ControlType() As ControlType
-    Get
-      Expand()
-      Return moControlType
-    End Get
-  End Property
+    ''' <summary>
+    ''' After this call the status holds the result instead of the parse state:
+    ''' Verify_No_Signature_Exists, Signature_Successfully_Verified or Signature_Error.
+    ''' </summary>
+    Public Overrides Sub Check(ByVal MemberStateCertificate As Tacho.Certificate, ByVal EquipmentCertificate As Tacho.Certificate)
+        Expand()
 
-  ' ControlActivityRecord ControlTime
-  ' --------------------- -------------------
-  Public ReadOnly Property ControlTime() As TimeReal
-    Get
-      Expand()
-      Return moControlTime
-    End Get
-  End Property
+        If moSignature Is Nothing Then
+            meStatus = Enumerations.Status.Verify_No_Signature_Exists
+            Exit Sub
+        End If
 
-  ' ControlActivityRecord ControlledCardNumber
-  ' --------------------- --------------------------
-  Public ReadOnly Property ControlledCardNumber() As FullCardNumber
-    Get
-      Expand()
-      Return moControlledCardNumber
-    End Get
-  End Property
+        Dim lnData() As Byte
 
-  ' ControlActivityRecord ControlledVehicleRegistration
-  ' --------------------- -------------------------------
-  Public ReadOnly Property ControlledVehicleRegistration() _
-         As VehicleRegistrationIdentification
-    Get
-      Expand()
-      Return moControlledVehicleRegistration
-    End Get
-  End Property
+        Dim llValid As Boolean = False
+        ' Every TrepID but VuTransferRecord was parsed by ExpandTrep22, so it is checked as the
+        ' second generation.
+        If miTrepID <> DigitalTREP.VuTransferRecord Then
+            ' For a buffer of one byte or less, llValid stays False and the status becomes
+            ' Signature_Error.
+            If myBuffer.Length > 1 Then
+                ' The signed bytes are those recorded by ExpandTrep22, from the date record up
+                ' to the signature.
+                lnData = ByteConverter.SubArray(myBuffer, miStartSignData, (miLengthSignData - miStartSignData))
+                llValid = moSignature.Check2Gen(lnData, MemberStateCertificate, EquipmentCertificate)
+            End If
+        Else
+            ' The signed data lies between the 2-byte prefix and the trailing 128-byte
+            ' signature. For example, a 500-byte buffer signs bytes 2 to 371, which is 370
+            ' bytes.
+            lnData = ByteConverter.SubArray(myBuffer, 2, (myBuffer.Length - 128 - 2))
+            llValid = moSignature.Check(lnData, MemberStateCertificate, EquipmentCertificate)
+        End If
 
-  ' ControlActivityRecord ControlDownloadPeriodBegin
-  ' --------------------- ------------------------------
-  Public ReadOnly Property ControlDownloadPeriodBegin() As TimeReal
-    Get
-      Expand()
-      Return moControlDownloadPeriodBegin
-    End Get
-  End Property
-
-  ' ControlActivityRecord ControlDownloadPeriodEnd
-  ' --------------------- ------------------------------
-  Public ReadOnly Property ControlDownloadPeriodEnd() As TimeReal
-    Get
-      Expand()
-      Return moControlDownloadPeriodEnd
-    End Get
-  End Property
-
+        If llValid Then
+            meStatus = Enumerations.Status.Signature_Successfully_Verified
+        Else
+            meStatus = Enumerations.Status.Signature_Error
+        End If
+    End Sub
 End Class
