@@ -149,8 +149,8 @@ Public Class Activity
                     ' The 128-byte signature is taken only if that many bytes remain.
                     ' Otherwise Signature stays Nothing and Check reports
                     ' Verify_No_Signature_Exists.
-                    If (liOffset + 128) <= myBuffer.Length Then
-                        moSignature = New Signature(ByteConverter.SubArray(myBuffer, liOffset, 128))
+                    If (liOffset + cn_Signature_Length) <= myBuffer.Length Then
+                        moSignature = New Signature(ByteConverter.SubArray(myBuffer, liOffset, cn_Signature_Length))
                     End If
 
                     meStatus = Enumerations.Status.Expanded
@@ -320,7 +320,7 @@ Public Class Activity
             ' The signed data lies between the 2-byte prefix and the trailing 128-byte
             ' signature. For example, a 500-byte buffer signs bytes 2 to 371, which is 370
             ' bytes.
-            lnData = ByteConverter.SubArray(myBuffer, 2, (myBuffer.Length - 128 - 2))
+            lnData = ByteConverter.SubArray(myBuffer, 2, (myBuffer.Length - cn_Signature_Length - 2))
             llValid = moSignature.Check(lnData, MemberStateCertificate, EquipmentCertificate)
         End If
 

@@ -127,7 +127,7 @@ Public Class CardControlActivityDataRecord
             Dim bCheck As Boolean = False
             ' A member-state certificate buffer longer than 194 bytes selects Check2Gen, and
             ' anything shorter uses Check.
-            If MemberStateCertificate.Buffer.Length > 194 Then
+            If MemberStateCertificate.Buffer.Length > cn_Certificate_Length Then
                 bCheck = moSignature.Check2Gen(myBuffer, MemberStateCertificate, EquipmentCertificate)
             Else
                 bCheck = moSignature.Check(myBuffer, MemberStateCertificate, EquipmentCertificate)

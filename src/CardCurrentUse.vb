@@ -86,7 +86,7 @@ Public Class CardCurrentUse
             meStatus = Enumerations.Status.NoSignature
         Else
             Dim bCheck As Boolean = False
-            If MemberStateCertificate.Buffer.Length > 194 Then
+            If MemberStateCertificate.Buffer.Length > cn_Certificate_Length Then
                 bCheck = moSignature.Check2Gen(myBuffer, MemberStateCertificate, EquipmentCertificate)
             Else
                 bCheck = moSignature.Check(myBuffer, MemberStateCertificate, EquipmentCertificate)

@@ -80,7 +80,7 @@ Public Class CardEventData
         Else
             Dim bCheckoutResult As Boolean = False
             ' Second Gen CA
-            If (MemberStateCertificate.Buffer.Length > 194) Then
+            If (MemberStateCertificate.Buffer.Length > cn_Certificate_Length) Then
                 bCheckoutResult = Me.moSignature.Check2Gen(Me.myBuffer, MemberStateCertificate, EquipmentCertificate)
             Else
                 bCheckoutResult = Me.moSignature.Check(Me.myBuffer, MemberStateCertificate, EquipmentCertificate)
@@ -291,7 +291,7 @@ Public Class CardFaultData
         Else
             Dim bCheckoutResult As Boolean = False
             ' Second Gen CA
-            If (MemberStateCertificate.Buffer.Length > 194) Then
+            If (MemberStateCertificate.Buffer.Length > cn_Certificate_Length) Then
                 bCheckoutResult = Me.moSignature.Check2Gen(Me.myBuffer, MemberStateCertificate, EquipmentCertificate)
             Else
                 bCheckoutResult = Me.moSignature.Check(Me.myBuffer, MemberStateCertificate, EquipmentCertificate)

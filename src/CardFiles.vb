@@ -140,7 +140,7 @@ Public Class Signature
             Key = EquipmentCertificate.GetKey(Key)
 
             '* Decrypt signature.
-            Key = RSADecryption.PublicRSADecrypt(Key.Substring(16, 256), Key.Substring(272, 16), ByteConverter.ToHex(ByteConverter.SubArray(Me.myBuffer, 0, 128)))
+            Key = RSADecryption.PublicRSADecrypt(Key.Substring(16, 256), Key.Substring(272, 16), ByteConverter.ToHex(ByteConverter.SubArray(Me.myBuffer, 0, cn_Signature_Length)))
 
             '* Check message header and trailer.
             If (Key.Substring(0, 6) <> "0001FF") Then Return (False)

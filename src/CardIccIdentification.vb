@@ -135,7 +135,7 @@ Public Class CardIccIdentification
             Dim b As Boolean = False
             ' A member-state certificate longer than 194 bytes selects the second-generation
             ' check. The whole record buffer is what gets verified.
-            If MemberStateCertificate.Buffer.Length > 194 Then
+            If MemberStateCertificate.Buffer.Length > cn_Certificate_Length Then
                 b = moSignature.Check2Gen(myBuffer, MemberStateCertificate, EquipmentCertificate)
             Else
                 b = moSignature.Check(myBuffer, MemberStateCertificate, EquipmentCertificate)

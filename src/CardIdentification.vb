@@ -102,7 +102,7 @@ Public Class ControlCardIdentification
             ' 211-byte buffer is what gets verified.
             Dim bCheckoutResult As Boolean = False
             ' Second Gen CA
-            If (MemberStateCertificate.Buffer.Length > 194) Then
+            If (MemberStateCertificate.Buffer.Length > cn_Certificate_Length) Then
                 bCheckoutResult = Me.moSignature.Check2Gen(Me.myBuffer, MemberStateCertificate, EquipmentCertificate)
             Else
                 bCheckoutResult = Me.moSignature.Check(Me.myBuffer, MemberStateCertificate, EquipmentCertificate)
@@ -205,7 +205,7 @@ Public Class CompanyCardIdentification
         Else
             Dim bCheckoutResult As Boolean = False
             ' Second Gen CA
-            If (MemberStateCertificate.Buffer.Length > 194) Then
+            If (MemberStateCertificate.Buffer.Length > cn_Certificate_Length) Then
                 bCheckoutResult = Me.moSignature.Check2Gen(Me.myBuffer, MemberStateCertificate, EquipmentCertificate)
             Else
                 bCheckoutResult = Me.moSignature.Check(Me.myBuffer, MemberStateCertificate, EquipmentCertificate)
@@ -779,7 +779,7 @@ Public Class LastCardDownload
         Else
             Dim bCheckoutResult As Boolean = False
             ' Second Gen CA
-            If (MemberStateCertificate.Buffer.Length > 194) Then
+            If (MemberStateCertificate.Buffer.Length > cn_Certificate_Length) Then
                 bCheckoutResult = Me.moSignature.Check2Gen(Me.myBuffer, MemberStateCertificate, EquipmentCertificate)
             Else
                 bCheckoutResult = Me.moSignature.Check(Me.myBuffer, MemberStateCertificate, EquipmentCertificate)
@@ -880,7 +880,7 @@ Public Class CardDrivingLicenceInformation
         Else
             Dim bCheckoutResult As Boolean = False
             ' Second Gen CA
-            If (MemberStateCertificate.Buffer.Length > 194) Then
+            If (MemberStateCertificate.Buffer.Length > cn_Certificate_Length) Then
                 bCheckoutResult = Me.moSignature.Check2Gen(Me.myBuffer, MemberStateCertificate, EquipmentCertificate)
             Else
                 bCheckoutResult = Me.moSignature.Check(Me.myBuffer, MemberStateCertificate, EquipmentCertificate)

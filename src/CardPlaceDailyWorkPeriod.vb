@@ -121,7 +121,7 @@ Public Class CardPlaceDailyWorkPeriod
             meStatus = Enumerations.Status.NoSignature
         Else
             Dim bCheck As Boolean = False
-            If MemberStateCertificate.Buffer.Length > 194 Then
+            If MemberStateCertificate.Buffer.Length > cn_Certificate_Length Then
                 bCheck = moSignature.Check2Gen(myBuffer, MemberStateCertificate, EquipmentCertificate)
             Else
                 bCheck = moSignature.Check(myBuffer, MemberStateCertificate, EquipmentCertificate)

@@ -33,7 +33,7 @@ Public Class Certificate
     Private Sub SetBuffer(Buffer As Byte())
         ' And binds tighter than Or, so the test is 194, or 204 through 341 inclusive. Every
         ' accepted length covers the first 186 bytes that GetKey reads.
-        If Buffer.Length = 194 Or Buffer.Length >= 204 And Buffer.Length <= 341 Then
+        If Buffer.Length = cn_Certificate_Length Or Buffer.Length >= 204 And Buffer.Length <= 341 Then
             Me.myBuffer = Buffer
             meStatus = Status.Parital
         Else

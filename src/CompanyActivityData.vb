@@ -125,7 +125,7 @@ Public Class CompanyActivityData
       ' Member-state certificates longer than 194 bytes are verified with Check2Gen, shorter
       ' ones with Check. The whole buffer, including the two index bytes, is passed as the
       ' signed data.
-      If MemberStateCertificate.Buffer.Length > 194 Then
+      If MemberStateCertificate.Buffer.Length > cn_Certificate_Length Then
         bOk = moSignature.Check2Gen(myBuffer, _
                                     MemberStateCertificate, _
                                     EquipmentCertificate)

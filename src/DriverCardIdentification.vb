@@ -89,7 +89,7 @@ Public Class DriverCardIdentification
             meStatus = Enumerations.Status.NoSignature
         Else
             Dim b As Boolean = False
-            If MemberStateCertificate.Buffer.Length > 194 Then
+            If MemberStateCertificate.Buffer.Length > cn_Certificate_Length Then
                 b = moSignature.Check2Gen(myBuffer, MemberStateCertificate, EquipmentCertificate)
             Else
                 b = moSignature.Check(myBuffer, MemberStateCertificate, EquipmentCertificate)

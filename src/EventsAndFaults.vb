@@ -134,8 +134,8 @@ Public Class EventsAndFaults
                     liOffset += liLength
                     ' The 128-byte signature is read only if it fits entirely. Otherwise
                     ' moSignature stays Nothing and Check reports the signature as not available.
-                    If liOffset + 128 <= myBuffer.Length Then
-                        moSignature = New Signature(ByteConverter.SubArray(myBuffer, liOffset, 128))
+                    If liOffset + cn_Signature_Length <= myBuffer.Length Then
+                        moSignature = New Signature(ByteConverter.SubArray(myBuffer, liOffset, cn_Signature_Length))
                     End If
                     meStatus = Status.Expand
 
@@ -286,7 +286,7 @@ Public Class EventsAndFaults
             ' First generation signs everything after the first two bytes, up to the trailing
             ' 128-byte signature. For a 1000-byte buffer that is bytes 2 to 871, which is 870
             ' bytes.
-            lbData = ByteConverter.SubArray(myBuffer, 2, myBuffer.Length - 128 - 2)
+            lbData = ByteConverter.SubArray(myBuffer, 2, myBuffer.Length - cn_Signature_Length - 2)
             lbResult = moSignature.Check(lbData, MemberStateCertificate, EquipmentCertificate)
 
         End If

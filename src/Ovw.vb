@@ -402,14 +402,16 @@ Public Class VU
                     ' The fixed overview fields after the 2-byte tag add up to 491 bytes, so
                     ' the lock count sits at Index + 493. With one 98-byte lock record and no
                     ' control records the block is 493 + 1 + 98 + 1 + 128 = 721 bytes long.
-                    iLength = iLength + 194 + 194 + 17 + 1 + 14 + 4 + 4 + 4 + 1 + 4 + 18 + 36
+                    iLength = iLength + cn_Certificate_Length + cn_Certificate_Length + cn_VehicleIdentificationNumber_Length +
+                              cn_VehicleRegistrationIdentificationStructure_Length + cn_TimeReal_Length + cn_VuDownloadablePeriod_Length +
+                              cn_CardSlotsStatus_Length + cn_VuDownloadActivityData_Length
                     iNumberOfRecords = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, iLength, 1))
                     ' Each count is one byte for overview records, so at most 255 records of
                     ' each kind are added.
-                    iLength = iLength + 1 + iNumberOfRecords * 98
+                    iLength = iLength + 1 + iNumberOfRecords * cn_VuCompanyLocksRecord_Length
                     iNumberOfRecords = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, iLength, 1))
-                    iLength = iLength + 1 + iNumberOfRecords * 31
-                    iLength = iLength + 128
+                    iLength = iLength + 1 + iNumberOfRecords * cn_VuControlActivityRecord_Length
+                    iLength = iLength + cn_Signature_Length
 
                 Case DigitalTREP.TrepID_Activities
                     iLength = iLength + 4 + 3
@@ -423,7 +425,7 @@ Public Class VU
                     iLength = iLength + 1 + iNumberOfRecords * 28
                     iNumberOfRecords = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, iLength, 2))
                     iLength = iLength + 2 + iNumberOfRecords * 5
-                    iLength = iLength + 128
+                    iLength = iLength + cn_Signature_Length
 
                 Case DigitalTREP.TrepID_EventsFaults
                     iNumberOfRecords = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, iLength, 1))
@@ -435,18 +437,18 @@ Public Class VU
                     iLength = iLength + 1 + iNumberOfRecords * 31
                     iNumberOfRecords = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, iLength, 1))
                     iLength = iLength + 1 + iNumberOfRecords * 98
-                    iLength = iLength + 128
+                    iLength = iLength + cn_Signature_Length
 
                 Case DigitalTREP.TrepID_DetailedSpeed
                     iNumberOfRecords = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, iLength, 2))
                     iLength = iLength + 2 + iNumberOfRecords * 64
-                    iLength = iLength + 128
+                    iLength = iLength + cn_Signature_Length
 
                 Case DigitalTREP.TrepID_TechnicalData
                     iLength = iLength + 36 + 36 + 16 + 8 + 4 + 4 + 4 + 8 + 8 + 8 + 4
                     iNumberOfRecords = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, iLength, 1))
                     iLength = iLength + 1 + iNumberOfRecords * 167
-                    iLength = iLength + 128
+                    iLength = iLength + cn_Signature_Length
 
                 Case DigitalTREP.TrepID_VuVehicleSpeedHistogram
                     iLength = iLength + 15

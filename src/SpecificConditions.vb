@@ -112,7 +112,7 @@ Public Class SpecificConditions
             ' 194 bytes uses Check2Gen, anything else uses Check. When a signature is present,
             ' MemberStateCertificate and its Buffer must both be set, or reading Length throws
             ' a NullReferenceException.
-            If MemberStateCertificate.Buffer.Length > 194 Then
+            If MemberStateCertificate.Buffer.Length > cn_Certificate_Length Then
                 bCheck = moSignature.Check2Gen(myBuffer, MemberStateCertificate, EquipmentCertificate)
             Else
                 bCheck = moSignature.Check(myBuffer, MemberStateCertificate, EquipmentCertificate)
@@ -633,7 +633,7 @@ Public Class NoOfCalibrationsSinceDownload
         Else
             Dim bCheck As Boolean = False
             ' Same certificate-length rule as in SpecificConditions.Check.
-            If MemberStateCertificate.Buffer.Length > 194 Then
+            If MemberStateCertificate.Buffer.Length > cn_Certificate_Length Then
                 bCheck = moSignature.Check2Gen(myBuffer, MemberStateCertificate, EquipmentCertificate)
             Else
                 bCheck = moSignature.Check(myBuffer, MemberStateCertificate, EquipmentCertificate)
@@ -799,7 +799,7 @@ Public Class WorkshopCardCalibrationData
         Else
             Dim bCheck As Boolean = False
             ' Same certificate-length rule as in SpecificConditions.Check.
-            If MemberStateCertificate.Buffer.Length > 194 Then
+            If MemberStateCertificate.Buffer.Length > cn_Certificate_Length Then
                 bCheck = moSignature.Check2Gen(myBuffer, MemberStateCertificate, EquipmentCertificate)
             Else
                 bCheck = moSignature.Check(myBuffer, MemberStateCertificate, EquipmentCertificate)
@@ -1349,7 +1349,7 @@ Public Class SensorInstallationSecData
         Else
             Dim bCheck As Boolean = False
             ' Same certificate-length rule as in SpecificConditions.Check.
-            If MemberStateCertificate.Buffer.Length > 194 Then
+            If MemberStateCertificate.Buffer.Length > cn_Certificate_Length Then
                 bCheck = moSignature.Check2Gen(myBuffer, MemberStateCertificate, EquipmentCertificate)
             Else
                 bCheck = moSignature.Check(myBuffer, MemberStateCertificate, EquipmentCertificate)
@@ -1464,7 +1464,7 @@ Public Class ControlCardControlActivityData
         Else
             Dim bCheck As Boolean = False
             ' Same certificate-length rule as in SpecificConditions.Check.
-            If MemberStateCertificate.Buffer.Length > 194 Then
+            If MemberStateCertificate.Buffer.Length > cn_Certificate_Length Then
                 bCheck = moSignature.Check2Gen(myBuffer, MemberStateCertificate, EquipmentCertificate)
             Else
                 bCheck = moSignature.Check(myBuffer, MemberStateCertificate, EquipmentCertificate)

@@ -87,8 +87,8 @@ Public Class DetailedSpeed
                     iOffset += iVuDetailedSpeedLengthData
                     ' If fewer than 128 bytes remain, no signature is created but the block
                     ' still counts as Parsed. Check then reports NoSignature.
-                    If iOffset + 128 <= myBuffer.Length Then
-                        moSignature = New Signature(SubArray(myBuffer, iOffset, 128))
+                    If iOffset + cn_Signature_Length <= myBuffer.Length Then
+                        moSignature = New Signature(SubArray(myBuffer, iOffset, cn_Signature_Length))
                     End If
                     meStatus = Enumerations.Status.Parsed
                 Else
@@ -191,7 +191,7 @@ Public Class DetailedSpeed
                 ' The signed data is everything between the 2 leading bytes and the final 128
                 ' bytes. A 324-byte buffer gives 324 - 128 - 2 = 194 bytes starting at offset
                 ' 2.
-                mySignData = SubArray(myBuffer, 2, myBuffer.Length - 128 - 2)
+                mySignData = SubArray(myBuffer, 2, myBuffer.Length - cn_Signature_Length - 2)
                 'Prüfroutine aufrufen
                 bResult = moSignature.Check(mySignData, MemberStateCertificate, EquipmentCertificate)
             End If

@@ -108,8 +108,8 @@ Public Class TechnicalData
                     ' With 2 calibration records the signature starts at 473, so the buffer
                     ' needs at least 601 bytes. A shorter buffer leaves moSignature as
                     ' Nothing.
-                    If iOffset + 128 <= myBuffer.Length Then
-                        moSignature = New Signature(SubArray(myBuffer, iOffset, 128))
+                    If iOffset + cn_Signature_Length <= myBuffer.Length Then
+                        moSignature = New Signature(SubArray(myBuffer, iOffset, cn_Signature_Length))
                     End If
                     meStatus = Enumerations.Status.Parsed
                 Else
@@ -246,7 +246,7 @@ Public Class TechnicalData
             Else
                 ' With 2 calibration records the buffer is 601 bytes, and 601 - 128 - 2 = 471
                 ' bytes starting at offset 2 are signed.
-                mySignData = SubArray(myBuffer, 2, myBuffer.Length - 128 - 2)
+                mySignData = SubArray(myBuffer, 2, myBuffer.Length - cn_Signature_Length - 2)
                 'Prüfroutine aufrufen
                 bResult = moSignature.Check(mySignData, MemberStateCertificate, EquipmentCertificate)
             End If

@@ -49,8 +49,8 @@ Public Class VuD1D2Status
             Next
             ' The 128-byte signature follows the records. Without it the signature stays
             ' Nothing and Check reports NoSignature.
-            If iEnd + 128 <= myBuffer.Length Then
-                moSignature = New Signature(ByteConverter.SubArray(myBuffer, iEnd, 128))
+            If iEnd + cn_Signature_Length <= myBuffer.Length Then
+                moSignature = New Signature(ByteConverter.SubArray(myBuffer, iEnd, cn_Signature_Length))
             End If
             meStatus = meStatus.DataAvailable
         End If
@@ -82,7 +82,7 @@ Public Class VuD1D2Status
         Else
             ' The signed span runs from offset 2 up to the final 128 bytes. For example, a
             ' 200-byte buffer signs bytes 2 to 71 (70 bytes).
-            If moSignature.Check(ByteConverter.SubArray(myBuffer, 2, myBuffer.Length - 128 - 2), MemberStateCertificate, EquipmentCertificate) = True Then
+            If moSignature.Check(ByteConverter.SubArray(myBuffer, 2, myBuffer.Length - cn_Signature_Length - 2), MemberStateCertificate, EquipmentCertificate) = True Then
                 meStatus = meStatus.SignatureValid
             Else
                 meStatus = meStatus.SignatureNotValid

@@ -71,8 +71,8 @@ Public Class VuEngineSpeedHistogram
             Position = Position + RecordSize
             ' Without 128 trailing bytes the signature stays Nothing and Check reports
             ' Unsigned.
-            If Position + 128 <= myBuffer.Length Then
-                moSignature = New Signature(ByteConverter.SubArray(myBuffer, Position, 128))
+            If Position + cn_Signature_Length <= myBuffer.Length Then
+                moSignature = New Signature(ByteConverter.SubArray(myBuffer, Position, cn_Signature_Length))
             End If
             meStatus = Enumerations.Status.Expanded
         End If
@@ -111,7 +111,7 @@ Public Class VuEngineSpeedHistogram
         If moSignature Is Nothing Then
             meStatus = Enumerations.Status.Unsigned
         Else
-            If moSignature.Check(ByteConverter.SubArray(myBuffer, 2, myBuffer.Length - 128 - 2), _
+            If moSignature.Check(ByteConverter.SubArray(myBuffer, 2, myBuffer.Length - cn_Signature_Length - 2), _
                 MemberStateCertificate, EquipmentCertificate) Then
                 meStatus = Enumerations.Status.Verified
             Else

@@ -54,8 +54,8 @@ Public Class VuExtraOdometer
 
             ' The signature is taken only if 128 bytes remain after the records. Otherwise it
             ' stays Nothing and Check reports NoSignature.
-            If i + 128 <= myBuffer.Length Then
-                moSignature = New Signature(ByteConverter.SubArray(myBuffer, i, 128))
+            If i + cn_Signature_Length <= myBuffer.Length Then
+                moSignature = New Signature(ByteConverter.SubArray(myBuffer, i, cn_Signature_Length))
             End If
 
             meStatus = meStatus.DataAvailable
@@ -86,7 +86,7 @@ Public Class VuExtraOdometer
         Else
             ' The signed span is fixed by the buffer length, from offset 2 up to the last 128
             ' bytes, whatever the record count says.
-            If moSignature.Check(ByteConverter.SubArray(myBuffer, 2, myBuffer.Length - 128 - 2), MemberStateCertificate, EquipmentCertificate) = True Then
+            If moSignature.Check(ByteConverter.SubArray(myBuffer, 2, myBuffer.Length - cn_Signature_Length - 2), MemberStateCertificate, EquipmentCertificate) = True Then
                 meStatus = meStatus.SignatureValid
             Else
                 meStatus = meStatus.SignatureNotValid

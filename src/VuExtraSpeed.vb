@@ -52,8 +52,8 @@ Public Class VuExtraSpeed
             moVuExtraSpeedData = New VuDetailedSpeedData(ByteConverter.SubArray(myBuffer, i, n))
             ' i now points just past the blocks, where the signature begins if one is present.
             i += n
-            If i + 128 <= myBuffer.Length Then
-                moSignature = New Signature(ByteConverter.SubArray(myBuffer, i, 128))
+            If i + cn_Signature_Length <= myBuffer.Length Then
+                moSignature = New Signature(ByteConverter.SubArray(myBuffer, i, cn_Signature_Length))
             End If
             meStatus = meStatus.DataAvailable
         End If
@@ -83,7 +83,7 @@ Public Class VuExtraSpeed
         Else
             ' The signed span is fixed by the buffer length, from offset 2 up to the last 128
             ' bytes.
-            If moSignature.Check(ByteConverter.SubArray(myBuffer, 2, myBuffer.Length - 128 - 2), MemberStateCertificate, EquipmentCertificate) = True Then
+            If moSignature.Check(ByteConverter.SubArray(myBuffer, 2, myBuffer.Length - cn_Signature_Length - 2), MemberStateCertificate, EquipmentCertificate) = True Then
                 meStatus = meStatus.SignatureValid
             Else
                 meStatus = meStatus.SignatureNotValid
