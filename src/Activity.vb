@@ -22,10 +22,10 @@ Public Class Activity
     ''' </summary>
     Private miStartSignData As Integer = 0
     ''' <summary>
-    ''' Holds the offset just after the last signed block, not a length. Check uses the
-    ''' difference from miStartSignData as the signed length.
+    ''' Holds the offset just after the last signed block. Check uses the difference from
+    ''' miStartSignData as the signed length.
     ''' </summary>
-    Private miLengthSignData As Integer = 0
+    Private miEndSignData As Integer = 0
     ''' <summary>
     ''' Set only after a successful ExpandTrep22; it stays 0 on the VuTransferRecord path.
     ''' </summary>
@@ -206,10 +206,10 @@ Public Class Activity
 
             ' The signed range ends here, after the specific conditions and before the
             ' signature record.
-            miLengthSignData = liOffset
+            miEndSignData = liOffset
             ' An empty or reversed range leaves nothing to verify. The status stays
             ' Validation_Error, so Expand does not run again.
-            If (miLengthSignData - miStartSignData) <= 0 Then
+            If (miEndSignData - miStartSignData) <= 0 Then
                 meStatus = Enumerations.Status.Validation_Error
                 Exit Sub
             End If
@@ -313,7 +313,7 @@ Public Class Activity
             If myBuffer.Length > 1 Then
                 ' The signed bytes are those recorded by ExpandTrep22, from the date record up
                 ' to the signature.
-                lnData = ByteConverter.SubArray(myBuffer, miStartSignData, (miLengthSignData - miStartSignData))
+                lnData = ByteConverter.SubArray(myBuffer, miStartSignData, (miEndSignData - miStartSignData))
                 llValid = moSignature.Check2Gen(lnData, MemberStateCertificate, EquipmentCertificate)
             End If
         Else

@@ -22,10 +22,9 @@ Public Class EventsAndFaults
     ''' </summary>
     Private miStartSignData As Integer = 0
     ''' <summary>
-    ''' Despite the name this holds an end offset, not a length; Check subtracts miStartSignData to
-    ''' get the length.
+    ''' Check subtracts miStartSignData from it to get the length.
     ''' </summary>
-    Private miLengthSignData As Integer = 0
+    Private miEndSignData As Integer = 0
     Private miEndOffset As Integer = 0
 
     Public Sub New()
@@ -189,10 +188,10 @@ Public Class EventsAndFaults
             moVuTimeAdjustmentData.TrepID = miTrepID
             liOffset = loVU2.GetOffsetOfRecordArray(RecordType.ExtendedCV, liOffset)
 
-            miLengthSignData = liOffset
+            miEndSignData = liOffset
             ' An empty or inverted range means the offsets are inconsistent, so stop before
             ' reading the signature.
-            If (miLengthSignData - miStartSignData) <= 0 Then
+            If (miEndSignData - miStartSignData) <= 0 Then
                 meStatus = Status.Error_CorruptData
                 Exit Sub
             End If
@@ -276,7 +275,7 @@ Public Class EventsAndFaults
 
                 ' Second generation verifies the range recorded by ExpandTrep23, from the fault
                 ' array up to the extended record array.
-                lbData = ByteConverter.SubArray(myBuffer, miStartSignData, miLengthSignData - miStartSignData)
+                lbData = ByteConverter.SubArray(myBuffer, miStartSignData, miEndSignData - miStartSignData)
                 lbResult = moSignature.Check2Gen(lbData, MemberStateCertificate, EquipmentCertificate)
 
             End If

@@ -547,7 +547,7 @@ Public Class Overview
     Inherits TachoSignature
 
     Private miStartSignData As Integer = 0
-    Private miLengthSignData As Integer = 0
+    Private miEndSignData As Integer = 0
     Private miEndOffset As Integer = 0
     Public Sub New()
         myBuffer = Nothing
@@ -714,10 +714,10 @@ Public Class Overview
             moVuControlActivityData.TrepID = CInt(miTrepID)
             ' This is the offset just past the control activity array and becomes the end of
             ' the signed range used by Check.
-            miLengthSignData = iLoadedPosition
+            miEndSignData = iLoadedPosition
             ' A span of zero or less means the record arrays did not advance. The signature is
             ' then not read, EndOffset stays 0 and the status is ExpandError.
-            If miLengthSignData - miStartSignData <= 0 Then
+            If miEndSignData - miStartSignData <= 0 Then
                 'Fejhl i datasruktur
                 meStatus = Status.ExpandError
                 Exit Sub
@@ -838,10 +838,9 @@ Public Class Overview
                 ' For a buffer of one byte or less nothing is verified and the result is
                 ' SignCheckError.
                 If myBuffer.Length > 1 Then
-                    ' miLengthSignData holds an end offset, not a length, so the signed span
-                    ' is end minus start. It runs from the VIN record array through the
-                    ' control activity array.
-                    oToBeSigned = ByteConverter.SubArray(myBuffer, miStartSignData, miLengthSignData - miStartSignData)
+                    ' The signed span is end minus start. It runs from the VIN record array
+                    ' through the control activity array.
+                    oToBeSigned = ByteConverter.SubArray(myBuffer, miStartSignData, miEndSignData - miStartSignData)
 
                     bOK = moSignature.Check2Gen(oToBeSigned, MemberStateCertificate, EquipmentCertificate)
                 End If

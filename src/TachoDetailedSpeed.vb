@@ -10,7 +10,7 @@ Public Class DetailedSpeed
     Inherits TachoSignature
     Private moVuDetailedSpeedData As VuDetailedSpeedData
     Private miStartSignData As Integer = 0
-    Private miLengthSignData As Integer = 0
+    Private miEndSignData As Integer = 0
     Private miEndOffset As Integer = 0
     Sub New()
         myBuffer = Nothing
@@ -102,7 +102,7 @@ Public Class DetailedSpeed
 
     ''' <summary>
     ''' Reads the second-generation layout. miStartSignData keeps the absolute start of the
-    ''' records. miLengthSignData keeps the absolute offset after them, not a length, and Check
+    ''' records. miEndSignData keeps the absolute offset after them, and Check
     ''' signs the range between the two.
     ''' </summary>
     Private Sub ExpandTrep24()
@@ -121,11 +121,11 @@ Public Class DetailedSpeed
             moVuDetailedSpeedData.TrepID = Enumerations.DigitalTREP.DetailedSpeed
             ' This is the offset just past the record array, which marks the end of the signed
             ' range.
-            miLengthSignData = iOffset
+            miEndSignData = iOffset
 
             ' If the record array gives no bytes, there is nothing to sign. The block becomes
             ' Invalid and the signature is not read.
-            If miLengthSignData - miStartSignData <= 0 Then
+            If miEndSignData - miStartSignData <= 0 Then
                 meStatus = Enumerations.Status.Invalid
                 Exit Sub
             End If
@@ -183,7 +183,7 @@ Public Class DetailedSpeed
             If miTrepID <> Enumerations.DigitalTREP.DetailedSpeedGen1 Then
                 'Signaturdaten bestimmen, wenn Signaturdaten vorhanden sind
                 If myBuffer.Length > 1 Then
-                    mySignData = SubArray(myBuffer, miStartSignData, miLengthSignData - miStartSignData)
+                    mySignData = SubArray(myBuffer, miStartSignData, miEndSignData - miStartSignData)
                     'Prüfroutine aufrufen
                     bResult = moSignature.Check2Gen(mySignData, MemberStateCertificate, EquipmentCertificate)
                 End If

@@ -15,7 +15,7 @@ Public Class TechnicalData
     Private moVuCalibrationData As VuCalibrationData
     Private moSensorExternalGNSS As SensorExternalGNSSCoupled
     Private miStartSignData As Integer = 0
-    Private miLengthSignData As Integer = 0
+    Private miEndSignData As Integer = 0
     Private miEndOffset As Integer = 0
 
     Sub New()
@@ -163,9 +163,9 @@ Public Class TechnicalData
                 iOffset = oVU2.GetOffsetOfRecordArray(Enumerations.RecordType.DeviceRelatedData, iOffset)
                 iOffset = oVU2.GetOffsetOfRecordArray(Enumerations.RecordType.SimpleCibrationData, iOffset)
 
-                ' This holds the absolute end of the signed data, not a length.
-                miLengthSignData = iOffset
-                If miLengthSignData - miStartSignData <= 0 Then
+                ' This holds the absolute end of the signed data.
+                miEndSignData = iOffset
+                If miEndSignData - miStartSignData <= 0 Then
                     meStatus = Enumerations.Status.Invalid
                     Exit Sub
                 End If
@@ -239,7 +239,7 @@ Public Class TechnicalData
                 If myBuffer.Length > 1 Then
                     ' This signs the bytes from the VuIdentification array up to the end of
                     ' the last skipped array.
-                    mySignData = SubArray(myBuffer, miStartSignData, miLengthSignData - miStartSignData)
+                    mySignData = SubArray(myBuffer, miStartSignData, miEndSignData - miStartSignData)
                     'Prüfroutine aufrufen
                     bResult = moSignature.Check2Gen(mySignData, MemberStateCertificate, EquipmentCertificate)
                 End If
