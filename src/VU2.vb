@@ -37,7 +37,7 @@ Public Class VU2
 	''' </summary>
 	Public Function FindTrepOffset(ByVal oTrep As Enumerations.DigitalTREP, ByVal oRecordType As Enumerations.RecordType) As Integer
 		For i As Integer = 0 To myBuffer.Length - 3
-			If myBuffer(i) = &H76 And CInt(myBuffer(i + 1)) = CInt(oTrep) And CInt(myBuffer(i + 2)) = CInt(oRecordType) Then
+			If myBuffer(i) = &H76 And myBuffer(i + 1) = oTrep And myBuffer(i + 2) = oRecordType Then
 				Return i + 2
 			End If
 		Next
@@ -46,7 +46,7 @@ Public Class VU2
 
 	Public Function FindTrepOffset(ByVal oTrep As Enumerations.DigitalTREP) As Integer
 		For i As Integer = 0 To myBuffer.Length - 2
-			If myBuffer(i) = &H76 And CInt(myBuffer(i + 1)) = CInt(oTrep) Then
+			If myBuffer(i) = &H76 And myBuffer(i + 1) = oTrep Then
 				Return i + 2
 			End If
 		Next
@@ -59,7 +59,7 @@ Public Class VU2
 	''' </summary>
 	Public Function FindTrepOffset(ByVal oTrep As Enumerations.DigitalTREP, ByVal iOffset As Integer) As Integer
 		For i As Integer = iOffset To myBuffer.Length - 2
-			If myBuffer(i) = &H76 And CInt(myBuffer(i + 1)) = CInt(oTrep) Then
+			If myBuffer(i) = &H76 And myBuffer(i + 1) = oTrep Then
 				Return i
 			End If
 		Next
@@ -68,7 +68,7 @@ Public Class VU2
 
 	Public Function FindTrep22Offset(ByVal iOffset As Integer) As Integer
 		For i As Integer = iOffset To myBuffer.Length - 2
-               If myBuffer(i) = &H76 And CInt(myBuffer(i + 1)) = &H22 Then
+               If myBuffer(i) = &H76 And myBuffer(i + 1) = Enumerations.DigitalTREP.TrepID_Activities2 Then
                    Return i
                End If
            Next
@@ -78,19 +78,17 @@ Public Class VU2
 	Public Function ParseECCertifikat() As ECCertificate
 		Dim iLength As Integer = 0
 		Dim i As Integer = 0
-		Dim m As Integer = 0
-		Dim n As Integer = 0
-		Dim mCertFullOffset As Integer = 0
-		Dim mCertPublicPointOffset As Integer = 0
-		Dim moEcc As New ECCertificate
-		Dim tmp As String = ""
+		Dim iBodyOffset As Integer = 0
+		Dim iSignDataLength As Integer = 0
+		Dim iObjectIdOffset As Integer = 0
+		Dim iPublicPointOffset As Integer = 0
+		Dim oEcc As New ECCertificate
 		Try
 			' Each byte is tested as a possible tag followed by a one-byte length. After a 7F
 			' constructed tag, i stops on the length byte, so the scan steps into the
 			' contents.
 			For i = 0 To myBuffer.Length - 2
-				tmp = ByteConverter.ToHex(ByteConverter.SubArray(myBuffer, i, 1))
-				Select Case tmp
+				Select Case ByteConverter.ToHex(ByteConverter.SubArray(myBuffer, i, 1))
 					Case "7F"
 						If ByteConverter.ToHex(ByteConverter.SubArray(myBuffer, i + 1, 1)) = "21" Then
 							iLength = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, i + 2, 1))
@@ -98,8 +96,8 @@ Public Class VU2
 						End If
 						If ByteConverter.ToHex(ByteConverter.SubArray(myBuffer, i + 1, 1)) = "4E" Then
 							iLength = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, i + 2, 1))
-							moEcc.Body = ByteConverter.SubArray(myBuffer, i + 3, iLength)
-							m = i
+							oEcc.Body = ByteConverter.SubArray(myBuffer, i + 3, iLength)
+							iBodyOffset = i
 							i = i + 2
 						End If
 						If ByteConverter.ToHex(ByteConverter.SubArray(myBuffer, i + 1, 1)) = "49" Then
@@ -108,27 +106,27 @@ Public Class VU2
 						End If
 					Case "42" 'CAR Certification Authority Reference
 						iLength = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, i + 1, 1))
-						moEcc.sAuthorityRef = ByteConverter.ToHex(ByteConverter.SubArray(myBuffer, i + 2, iLength))
+						oEcc.sAuthorityRef = ByteConverter.ToHex(ByteConverter.SubArray(myBuffer, i + 2, iLength))
 						' This leaves i on the last value byte, and the loop's increment moves
 						' it to the next tag. For example, tag 42 at i=10 with length 8 leaves
 						' i at 19, and the next pass starts at 20.
 						i = i + 1 + iLength
 					Case "06" 'Objekt ID
-						mCertFullOffset = i + 2
+						iObjectIdOffset = i + 2
 						iLength = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, i + 1, 1))
 						i = i + 1 + iLength
 					Case "86" 'Public Point second 64
-						mCertPublicPointOffset = i + 2
+						iPublicPointOffset = i + 2
 						' These are the bytes from just after the 06 tag and its length up to
 						' this 86 tag, which is the OID content used later for the curve
 						' lookup.
-						moEcc.DomainParameters = ByteConverter.ToHex(ByteConverter.SubArray(myBuffer, mCertFullOffset, i - mCertFullOffset))
+						oEcc.DomainParameters = ByteConverter.ToHex(ByteConverter.SubArray(myBuffer, iObjectIdOffset, i - iObjectIdOffset))
 						iLength = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, i + 1, 1))
 						i = i + 1 + iLength
 					Case "5F"
 						If ByteConverter.ToHex(ByteConverter.SubArray(myBuffer, i + 1, 1)) = "29" Then 'PROFILE Version
 							iLength = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, i + 2, 1))
-                               moEcc.ProfileID = CUShort(ByteConverter.ToUInt16(ByteConverter.SubArray(myBuffer, i + 3, iLength)))
+                               oEcc.ProfileID = CUShort(ByteConverter.ToUInt16(ByteConverter.SubArray(myBuffer, i + 3, iLength)))
                                ' The next If tests i + 1, which is the start of the following
                                ' tag. A 5F tag that follows is normally handled on the next pass
                                ' through the loop.
@@ -136,31 +134,31 @@ Public Class VU2
 						End If
 						If ByteConverter.ToHex(ByteConverter.SubArray(myBuffer, i + 1, 1)) = "4C" Then 'Holder Authorisation
 							iLength = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, i + 2, 1))
-                               moEcc.HolderAuthorisation = ByteConverter.ToHex(ByteConverter.SubArray(myBuffer, i + 3, iLength))
+                               oEcc.HolderAuthorisation = ByteConverter.ToHex(ByteConverter.SubArray(myBuffer, i + 3, iLength))
 							i = i + 2 + iLength
 						End If
 						If ByteConverter.ToHex(ByteConverter.SubArray(myBuffer, i + 1, 1)) = "20" Then 'Public Point first 64
 							' The public point is everything from after the 86 tag and its
 							' length up to this 5F20 tag.
-							moEcc.PublicPoint = ByteConverter.ToHex(ByteConverter.SubArray(myBuffer, mCertPublicPointOffset, i - mCertPublicPointOffset))
+							oEcc.PublicPoint = ByteConverter.ToHex(ByteConverter.SubArray(myBuffer, iPublicPointOffset, i - iPublicPointOffset))
 							iLength = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, i + 2, 1))
-							moEcc.sHolderRef = ByteConverter.ToHex(ByteConverter.SubArray(myBuffer, i + 3, iLength))
+							oEcc.sHolderRef = ByteConverter.ToHex(ByteConverter.SubArray(myBuffer, i + 3, iLength))
 							i = i + 2 + iLength
 						End If
 						If ByteConverter.ToHex(ByteConverter.SubArray(myBuffer, i + 1, 1)) = "25" Then 'DoB Certificate
 							iLength = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, i + 2, 1))
-                               moEcc.DateBegin = New TimeReal(ByteConverter.SubArray(myBuffer, i + 3, iLength)).ToDate
+                               oEcc.DateBegin = New TimeReal(ByteConverter.SubArray(myBuffer, i + 3, iLength)).ToDate
 							i = i + 2 + iLength
 						End If
 						If ByteConverter.ToHex(ByteConverter.SubArray(myBuffer, i + 1, 1)) = "24" Then 'DoE Certificate
 							iLength = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, i + 2, 1))
-                               moEcc.DateExpiration = New TimeReal(ByteConverter.SubArray(myBuffer, i + 3, iLength)).ToDate
+                               oEcc.DateExpiration = New TimeReal(ByteConverter.SubArray(myBuffer, i + 3, iLength)).ToDate
 							i = i + 2 + iLength
 						End If
 						If ByteConverter.ToHex(ByteConverter.SubArray(myBuffer, i + 1, 1)) = "37" Then 'Signature
-							n = i - m
+							iSignDataLength = i - iBodyOffset
 							iLength = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, i + 2, 1))
-							moEcc.Signature = ByteConverter.ToHex(ByteConverter.SubArray(myBuffer, i + 3, iLength))
+							oEcc.Signature = ByteConverter.ToHex(ByteConverter.SubArray(myBuffer, i + 3, iLength))
 							i += 2 + iLength
 						End If
 				End Select
@@ -168,68 +166,68 @@ Public Class VU2
 			' Both ends of the validity range are inclusive and are compared against today's
 			' date only. Any exception during parsing returns Nothing instead of a
 			' certificate.
-			If moEcc.DateExpiration >= Now.Date And moEcc.DateBegin <= Now.Date Then
-				' m is the position of the 7F4E tag, and n runs up to the 5F37 signature tag.
+			If oEcc.DateExpiration >= Now.Date And oEcc.DateBegin <= Now.Date Then
+				' iBodyOffset is the position of the 7F4E tag, and iSignDataLength runs up to
+				' the 5F37 signature tag.
 				' SignData therefore covers the body's tag, length and content. It is only
 				' filled in when the dates are valid.
-				moEcc.SignData = ByteConverter.ToHex(ByteConverter.SubArray(myBuffer, m, n))
-				moEcc.Valid = True
+				oEcc.SignData = ByteConverter.ToHex(ByteConverter.SubArray(myBuffer, iBodyOffset, iSignDataLength))
+				oEcc.Valid = True
 			Else
-				moEcc.Valid = False
+				oEcc.Valid = False
 			End If
 		Catch ex As Exception
-			moEcc = Nothing
+			oEcc = Nothing
 		End Try
 
-		Return moEcc
+		Return oEcc
 	End Function
 
-	Public Function VerifySignature(ByVal oCert As ECCertificate, ByVal sSignature As String, ByVal bySignData As String) As Boolean
+	Public Function VerifySignature(ByVal oCert As ECCertificate, ByVal sSignature As String, ByVal sSignData As String) As Boolean
 		Dim sId As String = GetDomainParameterIdentifier(oCert.DomainParameters)
 		' PublicPoint is hex: the first byte (two characters) is skipped, then X and Y follow,
 		' each half of the remaining characters.
 		Dim iCoordinateLength As Integer = (oCert.PublicPoint.Length - 2) \ 2
 		Dim byX As Byte() = FromHex(oCert.PublicPoint.Substring(2, iCoordinateLength))
 		Dim byY As Byte() = FromHex(oCert.PublicPoint.Substring(2 + iCoordinateLength, iCoordinateLength))
-		Dim byData As Byte() = FromHex(bySignData)
+		Dim byData As Byte() = FromHex(sSignData)
 		Dim bySig As Byte() = FromHex(sSignature)
-		Dim bVerified As Boolean = Verify(byX, byY, sId, byData, bySig)
-		Return bVerified
+		Return Verify(byX, byY, sId, byData, bySig)
 	End Function
 
 	Public Function GetOffsetOfRecordArray(ByVal oRecordType As Enumerations.RecordType, ByVal iOffset As Integer) As Integer
 		Dim i As Integer = iOffset
-		Dim byRecordLength As Integer = 0
-		Dim byRecordCount As Integer = 0
+		Dim iRecordSize As Integer = 0
+		Dim iRecordCount As Integer = 0
 		' The header is a type byte, a 2-byte record size and a 2-byte count, followed by size
 		' * count bytes of records.
-		If CType(oRecordType, Integer) = myBuffer(iOffset) Then
+		If oRecordType = myBuffer(iOffset) Then
 			i += 1
-               byRecordLength = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, i, 2))
+               iRecordSize = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, i, 2))
 			i += 2
-               byRecordCount = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, i, 2))
+               iRecordCount = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, i, 2))
 			i += 2
 			' For example, iOffset 100, size 10 and count 3 give 100 + 5 + 30 = 135. If the
 			' type does not match, iOffset is returned unchanged.
-			i += (byRecordLength * byRecordCount)
+			i += (iRecordSize * iRecordCount)
 		End If
-		Return CInt(i)
+		Return i
 	End Function
 
 	Public Function GetDataFromRecordArray(ByVal oRecordType As Enumerations.RecordType, ByVal iOffset As Integer, ByVal bRecordSet As Boolean) As Byte()
 		Dim i As Integer = iOffset
-		Dim byRecordCount As Integer = 0
+		Dim iRecordCount As Integer = 0
 		' {0} is returned when the type byte does not match or the count is zero.
 		Dim aByte As Byte() = New Byte() {0}
-		Dim byRecordSize As Integer = 0
-		If CType(oRecordType, Integer) = myBuffer(iOffset) Then
+		Dim iRecordSize As Integer = 0
+		If oRecordType = myBuffer(iOffset) Then
 			i += 1
-               byRecordSize = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, CInt(i), 2))
+               iRecordSize = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, i, 2))
 			i += 2
-               byRecordCount = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, CInt(i), 2))
+               iRecordCount = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, i, 2))
 			i += 2
 			' With bRecordSet False, only the first record is taken.
-			If bRecordSet = False AndAlso byRecordCount > 0 Then byRecordCount = 1
+			If bRecordSet = False AndAlso iRecordCount > 0 Then iRecordCount = 1
 			' The data starts one byte early, so it begins with the last byte of the count
 			' field, and that one byte is added once to the records' length.
 			Dim iLead As Integer = 0
@@ -237,8 +235,8 @@ Public Class VU2
 				iLead = 1
 				i -= 1
 			End If
-			If byRecordCount >= 1 Then
-				aByte = ByteConverter.SubArray(myBuffer, CInt(i), iLead + byRecordSize * byRecordCount)
+			If iRecordCount >= 1 Then
+				aByte = ByteConverter.SubArray(myBuffer, i, iLead + iRecordSize * iRecordCount)
 			End If
 		End If
 		Return aByte
@@ -246,31 +244,30 @@ Public Class VU2
 
 	Public Function GetDataFromRecordArray(ByVal oRecordType As Enumerations.RecordType, ByVal iOffset As Integer, ByVal bRecordSet As Boolean, ByRef aByte As Byte()) As Integer
 		Dim i As Integer = iOffset
-		Dim byRecordCount As Integer = 0
-		Dim byRecordSize As Integer = 0
+		Dim iRecordCount As Integer = 0
+		Dim iRecordSize As Integer = 0
 		Dim iOffsetSave As Integer = 0
-		aByte = FromHex("00")
-		If CType(oRecordType, Integer) = myBuffer(iOffset) Then
+		aByte = New Byte() {0}
+		If oRecordType = myBuffer(iOffset) Then
 			i += 1
-               byRecordSize = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, CInt(i), 2))
+               iRecordSize = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, i, 2))
 			i += 2
-               byRecordCount = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, CInt(i), 2))
+               iRecordCount = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, i, 2))
 			i += 2
 			' The end offset is taken before the count is reduced to 1, so the caller skips
 			' the whole array even when only the first record is returned.
-			iOffsetSave = i + (byRecordSize * byRecordCount)
-			If bRecordSet = False AndAlso byRecordCount > 0 Then byRecordCount = 1
-			If byRecordCount >= 1 Then
+			iOffsetSave = i + (iRecordSize * iRecordCount)
+			If bRecordSet = False AndAlso iRecordCount > 0 Then iRecordCount = 1
+			If iRecordCount >= 1 Then
 				' Only the first record is returned here, with an EE byte in front, so the
-				' array holds byRecordSize + 1 bytes.
+				' array holds iRecordSize + 1 bytes.
 				If oRecordType = Enumerations.RecordType.ServDescrByte Then
-					Dim aTmp As Byte() = ByteConverter.SubArray(myBuffer, CInt(i), byRecordSize)
-					Dim aHdr As Byte() = FromHex("EE")
-					ReDim aByte(byRecordSize)
-					aHdr.CopyTo(aByte, 0)
-					aTmp.CopyTo(aByte, 1)
+					Dim aRecord As Byte() = ByteConverter.SubArray(myBuffer, i, iRecordSize)
+					ReDim aByte(iRecordSize)
+					aByte(0) = &HEE
+					aRecord.CopyTo(aByte, 1)
 				Else
-					aByte = ByteConverter.SubArray(myBuffer, CInt(i), byRecordSize * byRecordCount)
+					aByte = ByteConverter.SubArray(myBuffer, i, iRecordSize * iRecordCount)
 				End If
 			End If
 		End If
@@ -296,8 +293,8 @@ Public Class VU2
            Dim signatureLength As Integer = CInt(signature.Length / 2)
            ' Sign 1 makes BigInteger treat the bytes as unsigned, so a set top bit does not make
            ' the value negative.
-           Dim r = New Org.BouncyCastle.Math.BigInteger(1, signature.Take(CInt(signatureLength)).ToArray)
-           Dim s = New Org.BouncyCastle.Math.BigInteger(1, signature.Skip(CInt(signatureLength)).ToArray)
+           Dim r = New Org.BouncyCastle.Math.BigInteger(1, signature.Take(signatureLength).ToArray)
+           Dim s = New Org.BouncyCastle.Math.BigInteger(1, signature.Skip(signatureLength).ToArray)
            ' The signature arrives as raw r followed by s. BouncyCastle's "withECDSA" signers
            ' expect a DER SEQUENCE of two INTEGERs, so it is re-encoded here.
            Dim signatureData = New Org.BouncyCastle.Asn1.DerSequence({New Org.BouncyCastle.Asn1.DerInteger(r), New Org.BouncyCastle.Asn1.DerInteger(s)}).GetDerEncoded
@@ -306,9 +303,7 @@ Public Class VU2
            Dim verifier = Org.BouncyCastle.Security.SignerUtilities.GetSigner(GetSignatureAlgorithmName(signatureLength * 8))
            verifier.Init(False, publicKey)
            verifier.BlockUpdate(signedData, 0, signedData.Length)
-           Dim verified As Boolean = verifier.VerifySignature(signatureData)
-
-           Return verified
+           Return verifier.VerifySignature(signatureData)
 	End Function
 
        Private Shared Function FromHex(ByVal hex As String) As Byte()
@@ -333,14 +328,14 @@ Public Class VU2
            Dim toBigIdentifierThreshold As Long = (Long.MaxValue >> 7) - 127
 
            Do While index < bytes.Length
-               Dim thisByte = bytes(index) And CType(255, Integer)
+               Dim thisByte = bytes(index) And 255
                If objectIdentifierNumber <= toBigIdentifierThreshold Then
 
                    ' processing a low objectIdentifierNumber
-                   objectIdentifierNumber += thisByte And CType(127, Integer)
+                   objectIdentifierNumber += thisByte And 127
                    ' A clear high bit ends an arc. For example, 2A gives "1.2", and 86 48 gives 6
                    ' * 128 + 72 = 840, so the result is "1.2.840".
-                   If (thisByte And CType(128, Integer)) = 0 Then
+                   If (thisByte And 128) = 0 Then
 
                        ' reached the end of a byte sequence that represents objectIdentifierNumber
                        If isFirstObjectIdentifierNumber Then
@@ -373,8 +368,8 @@ Public Class VU2
                    End If
                    ' After ShiftLeft(7) the low 7 bits are zero, so Or here gives the same result
                    ' as adding.
-                   objectIdentifierNumberBig = objectIdentifierNumberBig.Or(Org.BouncyCastle.Math.BigInteger.ValueOf(thisByte And CType(127, Integer)))
-                   If (thisByte And CType(128, Integer)) = 0 Then
+                   objectIdentifierNumberBig = objectIdentifierNumberBig.Or(Org.BouncyCastle.Math.BigInteger.ValueOf(thisByte And 127))
+                   If (thisByte And 128) = 0 Then
 
                        ' reached the end of a byte sequence that represents objectIdentifierNumberBig
                        If isFirstObjectIdentifierNumber Then
