@@ -167,37 +167,36 @@ Public Class Signature
     Friend Function Check2Gen(ByVal DataBuffer As Byte(), ByVal MemberStateCertificate As Certificate, ByVal EquipmentCertificate As Certificate) As Boolean
 
         '* Define return value.
-        Dim bValid As Object = False
+        Dim bValid As Boolean = False
 
         '* Try...
         Try
 
             '* Generate certificate as VU2 object.
-            Dim strCertificate As String = "7F2181C97F4E81825F2901004208FD45432001FFFF015F4C07FF534D5244540D7F494E06092B240303020801010786410408C04E3926C8DE85544240CDE40DAB70D2B47E0F83762522D7B0B8543B9B29DC80E5C67B82A62D55E3483AB4B00A24C2A2566C3786797A1A052822AB4BF1F2925F2008FD45432001FFFF015F25045B21B0005F24049B8FAE805F374065C62AC13DED147FA8D1D11A8F5BF2CF9E95DB1B43D253B48B615B2FE70B3FD82AA8D33D27F0F4D7367C04903BBBE6375B643A19C5B83D19FC7485DB476C7067"
-            Dim strCard As String = "7f2181c97f4e81825f2901204208fd45432001ffff015f4c07ff534d5244540d7f494e06092b24030302080101078641044e036ad99bb6d18beed99ed2595eaf455856ff5d7292f0823c4b71844ce9d77e1b8af6f7868a10891a16b6b88eb13746903b9de3a8ed2ac71527254e6e23dab05f2008fd45432001ffff015f2504586846805f240498d250805f37406df931ab92adb7157f2bdd4854c41e8bc9116de7c6f9ed8fb35d4aa5a49537e114dc5a92b43344e1a44283a6b344abab499b7441371b2cd958982f4162be6a6b"
-            Dim VU2 As VU2 = New VU2(ByteConverter.FromHex(strCertificate))
+            Dim strSecondRootCertificate As String = "7f2181c97f4e81825f2901204208fd45432001ffff015f4c07ff534d5244540d7f494e06092b24030302080101078641044e036ad99bb6d18beed99ed2595eaf455856ff5d7292f0823c4b71844ce9d77e1b8af6f7868a10891a16b6b88eb13746903b9de3a8ed2ac71527254e6e23dab05f2008fd45432001ffff015f2504586846805f240498d250805f37406df931ab92adb7157f2bdd4854c41e8bc9116de7c6f9ed8fb35d4aa5a49537e114dc5a92b43344e1a44283a6b344abab499b7441371b2cd958982f4162be6a6b"
+            Dim VU2 As VU2 = New VU2(ByteConverter.FromHex(ECCSignature.RootCertificate))
             '* Get certificate data.
-            Dim VUCert As ECCertificate = VU2.ParseECCertifikat()
+            Dim RootCert As ECCertificate = VU2.ParseECCertifikat()
             '* Set DataBuffer to decode/verify signature.
             VU2 = New VU2(MemberStateCertificate.Buffer)
             '* Get certificate data.
-            Dim CardCert As ECCertificate = VU2.ParseECCertifikat()
-            '* Verify certificate of Card
-            bValid = VU2.VerifySignature(VUCert, CardCert.Signature, CardCert.SignData)
+            Dim MemberStateCert As ECCertificate = VU2.ParseECCertifikat()
+            '* Verify the member-state certificate against the root.
+            bValid = VU2.VerifySignature(RootCert, MemberStateCert.Signature, MemberStateCert.SignData)
 
             If Not bValid Then
-                VU2 = New VU2(ByteConverter.FromHex(strCard))
-                VUCert = VU2.ParseECCertifikat()
-                bValid = VU2.VerifySignature(VUCert, CardCert.Signature, CardCert.SignData)
+                VU2 = New VU2(ByteConverter.FromHex(strSecondRootCertificate))
+                RootCert = VU2.ParseECCertifikat()
+                bValid = VU2.VerifySignature(RootCert, MemberStateCert.Signature, MemberStateCert.SignData)
             End If
 
-            If bValid And CardCert.Valid Then
+            If bValid And MemberStateCert.Valid Then
                 'Verify signature
                 VU2 = New VU2(EquipmentCertificate.Buffer)
-                Dim VUCert2 As ECCertificate = VU2.ParseECCertifikat()
-                bValid = VU2.VerifySignature(CardCert, VUCert2.Signature, VUCert2.SignData)
-                If bValid And (CardCert.sHolderRef = VUCert2.sAuthorityRef) And VUCert2.Valid Then
-                    bValid = VU2.VerifySignature(VUCert2, ByteConverter.ToHex(Me.myBuffer), ByteConverter.ToHex(DataBuffer))
+                Dim EquipmentCert As ECCertificate = VU2.ParseECCertifikat()
+                bValid = VU2.VerifySignature(MemberStateCert, EquipmentCert.Signature, EquipmentCert.SignData)
+                If bValid And (MemberStateCert.sHolderRef = EquipmentCert.sAuthorityRef) And EquipmentCert.Valid Then
+                    bValid = VU2.VerifySignature(EquipmentCert, ByteConverter.ToHex(Me.myBuffer), ByteConverter.ToHex(DataBuffer))
                 Else
                     bValid = False
                 End If
@@ -237,9 +236,9 @@ End Class
 
 Public Class ECCSignature
     '* <summary>
-    '* European root certificate of the second generation, against which CheckVU and CheckCard check the member-state certificate.
+    '* European root certificate of the second generation, against which CheckVU, CheckCard and Signature.Check2Gen check the member-state certificate.
     '* </summary>
-    Private Const RootCertificate As String = "7F2181C97F4E81825F2901004208FD45432001FFFF015F4C07FF534D5244540D7F494E06092B240303020801010786410408C04E3926C8DE85544240CDE40DAB70D2B47E0F83762522D7B0B8543B9B29DC80E5C67B82A62D55E3483AB4B00A24C2A2566C3786797A1A052822AB4BF1F2925F2008FD45432001FFFF015F25045B21B0005F24049B8FAE805F374065C62AC13DED147FA8D1D11A8F5BF2CF9E95DB1B43D253B48B615B2FE70B3FD82AA8D33D27F0F4D7367C04903BBBE6375B643A19C5B83D19FC7485DB476C7067"
+    Friend Const RootCertificate As String = "7F2181C97F4E81825F2901004208FD45432001FFFF015F4C07FF534D5244540D7F494E06092B240303020801010786410408C04E3926C8DE85544240CDE40DAB70D2B47E0F83762522D7B0B8543B9B29DC80E5C67B82A62D55E3483AB4B00A24C2A2566C3786797A1A052822AB4BF1F2925F2008FD45432001FFFF015F25045B21B0005F24049B8FAE805F374065C62AC13DED147FA8D1D11A8F5BF2CF9E95DB1B43D253B48B615B2FE70B3FD82AA8D33D27F0F4D7367C04903BBBE6375B643A19C5B83D19FC7485DB476C7067"
     '* <summary>
     '* Signature.
     '* </summary>
@@ -369,24 +368,23 @@ Public Class ECCSignature
         Try
 
             '* Generate certificate as VU2 object.
-            Dim strCertificate As String = RootCertificate
-            Dim VU2 As VU2 = New VU2(ByteConverter.FromHex(strCertificate))
+            Dim VU2 As VU2 = New VU2(ByteConverter.FromHex(RootCertificate))
             '* Get certificate data.
-            Dim VUCert As ECCertificate = VU2.ParseECCertifikat()
+            Dim RootCert As ECCertificate = VU2.ParseECCertifikat()
             '* Set DataBuffer to decode/verify signature.
             VU2 = New VU2(MemberStateCertificate.Buffer)
             '* Get certificate data.
-            Dim CardCert As ECCertificate = VU2.ParseECCertifikat()
-            '* Verify certificate of Card
-            bValid = VU2.VerifySignature(VUCert, CardCert.Signature, CardCert.SignData)
+            Dim MemberStateCert As ECCertificate = VU2.ParseECCertifikat()
+            '* Verify the member-state certificate against the root.
+            bValid = VU2.VerifySignature(RootCert, MemberStateCert.Signature, MemberStateCert.SignData)
 
             If bValid Then
                 'Verify signature
                 VU2 = New VU2(EquipmentCertificate.Buffer)
-                Dim VUCert2 As ECCertificate = VU2.ParseECCertifikat()
-                bValid = VU2.VerifySignature(CardCert, VUCert2.Signature, VUCert2.SignData)
-                If bValid And (CardCert.sHolderRef = VUCert2.sAuthorityRef) Then
-                    bValid = VU2.VerifySignature(VUCert2, ByteConverter.ToHex(Me.myBuffer), ByteConverter.ToHex(DataBuffer))
+                Dim EquipmentCert As ECCertificate = VU2.ParseECCertifikat()
+                bValid = VU2.VerifySignature(MemberStateCert, EquipmentCert.Signature, EquipmentCert.SignData)
+                If bValid And (MemberStateCert.sHolderRef = EquipmentCert.sAuthorityRef) Then
+                    bValid = VU2.VerifySignature(EquipmentCert, ByteConverter.ToHex(Me.myBuffer), ByteConverter.ToHex(DataBuffer))
                 Else
                     bValid = False
                 End If
@@ -419,17 +417,17 @@ Public Class ECCSignature
             '* Set DataBuffer to decode/verify signature.
             VU2 = New VU2(MemberStateCertificate.Buffer)
             '* Get certificate data.
-            Dim CardCert As ECCertificate = VU2.ParseECCertifikat()
-            '* Verify certificate of Card against the root.
-            bValid = VU2.VerifySignature(RootCert, CardCert.Signature, CardCert.SignData)
+            Dim MemberStateCert As ECCertificate = VU2.ParseECCertifikat()
+            '* Verify the member-state certificate against the root.
+            bValid = VU2.VerifySignature(RootCert, MemberStateCert.Signature, MemberStateCert.SignData)
 
             If bValid Then
                 'Verify signature
                 VU2 = New VU2(EquipmentCertificate.Buffer)
-                Dim VUCert2 As ECCertificate = VU2.ParseECCertifikat()
-                bValid = VU2.VerifySignature(CardCert, VUCert2.Signature, VUCert2.SignData)
-                If bValid And (CardCert.sHolderRef = VUCert2.sAuthorityRef) Then
-                    bValid = VU2.VerifySignature(VUCert2, ByteConverter.ToHex(Me.myBuffer), ByteConverter.ToHex(DataBuffer))
+                Dim EquipmentCert As ECCertificate = VU2.ParseECCertifikat()
+                bValid = VU2.VerifySignature(MemberStateCert, EquipmentCert.Signature, EquipmentCert.SignData)
+                If bValid And (MemberStateCert.sHolderRef = EquipmentCert.sAuthorityRef) Then
+                    bValid = VU2.VerifySignature(EquipmentCert, ByteConverter.ToHex(Me.myBuffer), ByteConverter.ToHex(DataBuffer))
                 Else
                     bValid = False
                 End If
