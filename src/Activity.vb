@@ -120,29 +120,29 @@ Public Class Activity
 
                     ' Each block starts with its own count, and its length includes the count
                     ' bytes, e.g. 3 card records give 2 + 3 * 129 = 389 bytes.
-                    Dim liNumberOfIWRecords As Integer = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, liOffset, 2))
-                    Dim liLength As Integer = 2 + (liNumberOfIWRecords * 129)
+                    Dim liNumberOfRecords As Integer = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, liOffset, 2))
+                    Dim liLength As Integer = 2 + (liNumberOfRecords * 129)
                     ' The slice passed on keeps the 2-byte count; VuCardIWData starts its
                     ' records at offset 2.
                     moVuCardIWData = New VuCardIWData(ByteConverter.SubArray(myBuffer, liOffset, liLength))
                     liOffset += liLength
 
-                    liNumberOfIWRecords = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, liOffset, 2))
+                    liNumberOfRecords = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, liOffset, 2))
                     ' Activity changes take 2 bytes each, e.g. 10 changes make 2 + 10 * 2 = 22
                     ' bytes.
-                    liLength = 2 + (liNumberOfIWRecords * 2)
+                    liLength = 2 + (liNumberOfRecords * 2)
                     moVuActivityDailyData = New VuActivityDailyData(ByteConverter.SubArray(myBuffer, liOffset, liLength))
                     liOffset += liLength
 
                     ' Place records have a 1-byte count and take 28 bytes each.
-                    liNumberOfIWRecords = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, liOffset, 1))
-                    liLength = 1 + (liNumberOfIWRecords * 28)
+                    liNumberOfRecords = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, liOffset, 1))
+                    liLength = 1 + (liNumberOfRecords * 28)
                     moVuPlaceDailyWorkPeriodData = New VuPlaceDailyWorkPeriodData(ByteConverter.SubArray(myBuffer, liOffset, liLength))
                     liOffset += liLength
 
                     ' Specific conditions have a 2-byte count and take 5 bytes each.
-                    liNumberOfIWRecords = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, liOffset, 2))
-                    liLength = 2 + (liNumberOfIWRecords * 5)
+                    liNumberOfRecords = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, liOffset, 2))
+                    liLength = 2 + (liNumberOfRecords * 5)
                     moVuSpecificConditionData = New VuSpecificConditionData(ByteConverter.SubArray(myBuffer, liOffset, liLength))
                     liOffset += liLength
 

@@ -49,40 +49,41 @@ Public Class CardDriverActivity
             ' The cyclic area is copied twice back to back, so a record that wraps past its end
             ' can be sliced as one run. A 100-byte area gives a 201-element array with the copies
             ' at 0 and 100.
-            Dim iBuffer((myBuffer.Length - 4) * 2) As Byte
+            Dim aCyclicData((myBuffer.Length - 4) * 2) As Byte
             Dim iBytes As Integer = myBuffer.Length - 4
-            Array.Copy(myBuffer, 4, iBuffer, 0, iBytes)
-            Array.Copy(myBuffer, 4, iBuffer, iBytes, iBytes)
+            Array.Copy(myBuffer, 4, aCyclicData, 0, iBytes)
+            Array.Copy(myBuffer, 4, aCyclicData, iBytes, iBytes)
 
-            Dim i1 As Integer = GARTENIA.Tacho.ByteConverter.ToInt32(GARTENIA.Tacho.ByteConverter.SubArray(myBuffer, 0, 2))
-            Dim i2 As Integer = GARTENIA.Tacho.ByteConverter.ToInt32(GARTENIA.Tacho.ByteConverter.SubArray(myBuffer, 2, 2))
+            Dim iOldestRecord As Integer = GARTENIA.Tacho.ByteConverter.ToInt32(GARTENIA.Tacho.ByteConverter.SubArray(myBuffer, 0, 2))
+            Dim iNewestRecord As Integer = GARTENIA.Tacho.ByteConverter.ToInt32(GARTENIA.Tacho.ByteConverter.SubArray(myBuffer, 2, 2))
             ' Pointers outside the area mark the block missing rather than raising an error.
-            If i1 < 0 OrElse i2 < 0 OrElse i1 >= iBytes OrElse i2 >= iBytes OrElse i1 + 4 > iBuffer.Length Then
+            If iOldestRecord < 0 OrElse iNewestRecord < 0 OrElse iOldestRecord >= iBytes OrElse iNewestRecord >= iBytes OrElse iOldestRecord + 4 > aCyclicData.Length Then
                 meStatus = Enumerations.Status.StatusMissing
                 Exit Sub
             End If
             ' Equal pointers with a zero length field mean an empty area. The block is expanded
             ' with no records, and ActivityDailyRecords stays Nothing.
-            If i1 = i2 Then
-                If GARTENIA.Tacho.ByteConverter.ToInt32(GARTENIA.Tacho.ByteConverter.SubArray(iBuffer, i1 + 2, 2)) = 0 Then
+            If iOldestRecord = iNewestRecord Then
+                If GARTENIA.Tacho.ByteConverter.ToInt32(GARTENIA.Tacho.ByteConverter.SubArray(aCyclicData, iOldestRecord + 2, 2)) = 0 Then
                     meStatus = Enumerations.Status.StatusExpanded
                     Exit Sub
                 End If
             End If
 
-            ' When the last pointer lies before the first, it is moved into the second copy. With
-            ' a 100-byte area, i1 = 80 and i2 = 20, i2 becomes 120.
-            If i2 < i1 Then i2 = i2 + iBytes
+            ' When the newest record lies before the oldest, it is moved into the second copy.
+            ' With a 100-byte area, iOldestRecord = 80 and iNewestRecord = 20, iNewestRecord
+            ' becomes 120.
+            If iNewestRecord < iOldestRecord Then iNewestRecord = iNewestRecord + iBytes
             moActivityDailyRecords = New CardActivityDailyRecords
-            Dim i As Integer = i1
-            Do While i <= i2
-                If i + 4 > iBuffer.Length Then
+            Dim i As Integer = iOldestRecord
+            Do While i <= iNewestRecord
+                If i + 4 > aCyclicData.Length Then
                     meStatus = Enumerations.Status.StatusMissing
                     Exit Sub
                 End If
                 ' Bytes 2-3 of each record hold its full length, including the 4 header bytes.
-                Dim iRecordLength As Integer = GARTENIA.Tacho.ByteConverter.ToInt32(GARTENIA.Tacho.ByteConverter.SubArray(iBuffer, i + 2, 2))
-                If iRecordLength < 0 OrElse i + iRecordLength > iBuffer.Length Then
+                Dim iRecordLength As Integer = GARTENIA.Tacho.ByteConverter.ToInt32(GARTENIA.Tacho.ByteConverter.SubArray(aCyclicData, i + 2, 2))
+                If iRecordLength < 0 OrElse i + iRecordLength > aCyclicData.Length Then
                     meStatus = Enumerations.Status.StatusMissing
                     Exit Sub
                 End If
@@ -93,7 +94,7 @@ Public Class CardDriverActivity
                     ' A failure building any record marks the whole block missing. Records already
                     ' added stay in the collection.
                     Try
-                        Dim oCardActivityDailyRecord As New CardActivityDailyRecord(GARTENIA.Tacho.ByteConverter.SubArray(iBuffer, i, iRecordLength))
+                        Dim oCardActivityDailyRecord As New CardActivityDailyRecord(GARTENIA.Tacho.ByteConverter.SubArray(aCyclicData, i, iRecordLength))
                         moActivityDailyRecords.Add(oCardActivityDailyRecord)
                         i = i + iRecordLength
                     Catch ex As Exception

@@ -54,31 +54,30 @@ Public Class CompanyActivityData
   ' CompanyActivityData Expand
   ' ------------------- ------
   Private Sub Expand()
-    Dim N As Integer, M As Integer, X As Integer
-    Dim moCompanyActivityRecord As CompanyActivityRecord
+    Dim iStartOldestRecord As Integer, iOffset As Integer
+    Dim oCompanyActivityRecord As CompanyActivityRecord
     If meStatus = Enumerations.Status.Initialized Then
       moCompanyActivityRecords = New CompanyActivityRecords
-      ' The records are treated as a ring, and N is the offset just past the record at the
-      ' stored index. Example: index 3 gives (3 + 1) * 46 + 2 = 186.
-      N = (ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, 0, 2)) + 1) * 46 + 2
+      ' The records are treated as a ring, and iStartOldestRecord is the offset just past the
+      ' record at the stored index. Example: index 3 gives (3 + 1) * 46 + 2 = 186.
+      iStartOldestRecord = (ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, 0, 2)) + 1) * 46 + 2
       ' An offset outside the buffer falls back to the end of the last whole record. Example:
       ' 232 bytes gives 2 + 5 * 46 = 232, so the first loop adds nothing and all records come in
       ' stored order.
-      If N < 2 OrElse N > myBuffer.Length Then
-        N = 2 + ((myBuffer.Length - 2) \ 46) * 46
+      If iStartOldestRecord < 2 OrElse iStartOldestRecord > myBuffer.Length Then
+        iStartOldestRecord = 2 + ((myBuffer.Length - 2) \ 46) * 46
       End If
-      M = N
-      ' Records from N to the end are added first, then those from offset 2 up to N. With 232
-      ' bytes and N = 186 the order is record 4, then records 0 to 3, so the record at the
-      ' stored index ends up last.
-      For X = M To myBuffer.Length - 1 Step 46
-        moCompanyActivityRecord = New CompanyActivityRecord(ByteConverter.SubArray(myBuffer, X, 46))
-        moCompanyActivityRecords.Add(moCompanyActivityRecord)
-      Next X
-      For X = 2 To N - 1 Step 46
-        moCompanyActivityRecord = New CompanyActivityRecord(ByteConverter.SubArray(myBuffer, X, 46))
-        moCompanyActivityRecords.Add(moCompanyActivityRecord)
-      Next X
+      ' Records from iStartOldestRecord to the end are added first, then those from offset 2 up
+      ' to it. With 232 bytes and iStartOldestRecord = 186 the order is record 4, then records 0
+      ' to 3, so the record at the stored index ends up last.
+      For iOffset = iStartOldestRecord To myBuffer.Length - 1 Step 46
+        oCompanyActivityRecord = New CompanyActivityRecord(ByteConverter.SubArray(myBuffer, iOffset, 46))
+        moCompanyActivityRecords.Add(oCompanyActivityRecord)
+      Next iOffset
+      For iOffset = 2 To iStartOldestRecord - 1 Step 46
+        oCompanyActivityRecord = New CompanyActivityRecord(ByteConverter.SubArray(myBuffer, iOffset, 46))
+        moCompanyActivityRecords.Add(oCompanyActivityRecord)
+      Next iOffset
       ' From here on Expand is a no-op, so the records are built once per buffer.
       meStatus = Enumerations.Status.Expandet
     End If

@@ -724,41 +724,41 @@ Public Class WorkshopCardCalibrationData
             moCalibrationTotalNumber = New CalibrationTotalNumber(ByteConverter.SubArray(myBuffer, 0, 2))
             moWorkshopCardCalibrationRecords = New WorkshopCardCalibrationRecords
 
-            Dim IntSpaceCounter As Integer = 105
+            Dim iRecordSize As Integer = 105
             ' Generation 1 layout: the pointer is the single byte at offset 2, and 105-byte
             ' records start at offset 3. The result is the offset of the slot after the
             ' pointer slot. Example: pointer 1 gives (1 + 1) * 105 + 3 = 213. The first loop
             ' below reads from 213 to the end of the buffer, and the second reads offsets 3
             ' and 108, so the pointer slot is added last.
-            Dim iStartNewestRecord As Integer = (ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, 2, 1)) + 1) * IntSpaceCounter + 3
+            Dim iStartNewestRecord As Integer = (ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, 2, 1)) + 1) * iRecordSize + 3
             ' newest record
             If mbGeneration2 Then
                 ' generation 2
-                IntSpaceCounter = 178
+                iRecordSize = 178
                 ' Generation 2 does not use the pointer. Records of 178 bytes start at offset
                 ' 4, and CalibrationTotalNumber from bytes 0–1 sets how many are read, in
                 ' storage order. Example: a total of 2 gives an end of 356, so records are cut
                 ' at offsets 4 and 182. A total of 0 reads none.
-                iStartNewestRecord = (ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, 0, 2))) * IntSpaceCounter
-                For i As Integer = 4 To iStartNewestRecord Step IntSpaceCounter
-                    If i + IntSpaceCounter > myBuffer.Length Then Exit For
-                    Dim workshopCardCalibrationRecord As New WorkshopCardCalibrationRecord(ByteConverter.SubArray(myBuffer, i, IntSpaceCounter))
+                iStartNewestRecord = (ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, 0, 2))) * iRecordSize
+                For i As Integer = 4 To iStartNewestRecord Step iRecordSize
+                    If i + iRecordSize > myBuffer.Length Then Exit For
+                    Dim workshopCardCalibrationRecord As New WorkshopCardCalibrationRecord(ByteConverter.SubArray(myBuffer, i, iRecordSize))
                     moWorkshopCardCalibrationRecords.Add(workshopCardCalibrationRecord)
                 Next
 
             Else
                 ' generation 1
                 ' older records than newest record
-                For i As Integer = iStartNewestRecord To myBuffer.Length - 1 Step IntSpaceCounter
+                For i As Integer = iStartNewestRecord To myBuffer.Length - 1 Step iRecordSize
                     ' A trailing fragment shorter than 105 bytes is skipped.
-                    If i + IntSpaceCounter > myBuffer.Length Then Exit For
-                    Dim workshopCardCalibrationRecord As New WorkshopCardCalibrationRecord(ByteConverter.SubArray(myBuffer, i, IntSpaceCounter))
+                    If i + iRecordSize > myBuffer.Length Then Exit For
+                    Dim workshopCardCalibrationRecord As New WorkshopCardCalibrationRecord(ByteConverter.SubArray(myBuffer, i, iRecordSize))
                     moWorkshopCardCalibrationRecords.Add(workshopCardCalibrationRecord)
                 Next
                 ' newest record
-                For i As Integer = (3) To iStartNewestRecord - 1 Step IntSpaceCounter
-                    If i + IntSpaceCounter > myBuffer.Length Then Exit For
-                    Dim workshopCardCalibrationRecord As New WorkshopCardCalibrationRecord(ByteConverter.SubArray(myBuffer, i, IntSpaceCounter))
+                For i As Integer = (3) To iStartNewestRecord - 1 Step iRecordSize
+                    If i + iRecordSize > myBuffer.Length Then Exit For
+                    Dim workshopCardCalibrationRecord As New WorkshopCardCalibrationRecord(ByteConverter.SubArray(myBuffer, i, iRecordSize))
                     moWorkshopCardCalibrationRecords.Add(workshopCardCalibrationRecord)
                 Next
             End If

@@ -77,11 +77,11 @@ Public Class DetailedSpeed
                 If miTrepID = Enumerations.DigitalTREP.DetailedSpeedGen1 Then
                     ' The first two bytes are skipped. The record count sits at offset 2.
                     Dim iOffset As Integer = 2
-                    Dim iVuDetailedSpeedLength As Integer = ToInt32(SubArray(myBuffer, iOffset, 2))
+                    Dim iNumberOfBlocks As Integer = ToInt32(SubArray(myBuffer, iOffset, 2))
                     ' The length includes the 2-byte count, which is why VuDetailedSpeedData's
                     ' first-generation loop starts at 2. For example, a count of 3 gives 2 + 3
                     ' * 64 = 194 bytes.
-                    Dim iVuDetailedSpeedLengthData As Integer = 2 + iVuDetailedSpeedLength * 64
+                    Dim iVuDetailedSpeedLengthData As Integer = 2 + iNumberOfBlocks * 64
                     moVuDetailedSpeedData = New VuDetailedSpeedData(
                                                 SubArray(myBuffer, iOffset, iVuDetailedSpeedLengthData))
                     iOffset += iVuDetailedSpeedLengthData

@@ -96,9 +96,9 @@ Public Class TechnicalData
 
                     'VuCalibrationData
                     'Feststellen wieviele Kalibrierdaten vorhanden sind 167 Bytes pro Record, 1 Byte Anzahl
-                    Dim iCDLength As Integer = ToInt32(SubArray(myBuffer, iOffset, 1))
+                    Dim iNumberOfCalibrationRecords As Integer = ToInt32(SubArray(myBuffer, iOffset, 1))
                     'Gesamtlänge der Kalibrierdaten (inkl. Anzahlbyte)
-                    iLength = 1 + iCDLength * 167
+                    iLength = 1 + iNumberOfCalibrationRecords * 167
                     ' The slice starts at the count byte. This path leaves the TrepID of
                     ' VuCalibrationData unset, so its loop starts at 1 and skips that byte.
                     ' For example, a count of 2 gives 1 + 2 * 167 = 335 bytes.
