@@ -51,7 +51,7 @@ Public Class BCDString
 
 	Public Function ToInt32() As Integer
 		Dim iValue As Integer = 0
-		If CType(meStatus, Integer) > 0 Then
+		If meStatus > 0 Then
 			For Each b As Byte In myBuffer
 				iValue = iValue * 100 + (b >> 4) * 10 + (b And &HF)
 			Next
@@ -60,7 +60,7 @@ Public Class BCDString
 	End Function
 
 	Public Overrides Function ToString() As String
-		If CType(meStatus, Integer) > 0 Then
+		If meStatus > 0 Then
 			Return ByteConverter.ToHex(myBuffer)
 		Else
 			Return Nothing

@@ -50,7 +50,7 @@ Public Class CardNumber
 #End Region
 
 	Public Overrides Function ToString() As String
-		If CType(meStatus, Integer) > 0 Then
+		If meStatus > 0 Then
 			Return ByteConverter.ToString(myBuffer)
 		Else
 			Return Nothing

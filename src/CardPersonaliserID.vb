@@ -55,7 +55,7 @@ Public Class CardPersonaliserID
 #End Region
 
 	Public Function ToInt32() As Integer
-		If CType(meStatus, Integer) > 0 Then
+		If meStatus > 0 Then
 			' Range is 0 to 255; 0 is also returned for invalid data.
 			Return CInt(myBuffer(0))
 		Else
@@ -64,7 +64,7 @@ Public Class CardPersonaliserID
 	End Function
 
 	Public Overrides Function ToString() As String
-		If CType(meStatus, Integer) > 0 Then
+		If meStatus > 0 Then
 			' Returns Nothing when the length was wrong.
 			Return ByteConverter.ToHex(myBuffer)
 		Else

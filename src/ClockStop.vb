@@ -50,7 +50,7 @@ Public Class ClockStop
 #End Region
 
 	Public Function ToInt32() As Integer
-		If CType(meStatus, Integer) > 0 Then
+		If meStatus > 0 Then
 			Return CInt(myBuffer(0))
 		Else
 			Return 0
@@ -58,7 +58,7 @@ Public Class ClockStop
 	End Function
 
 	Public Overrides Function ToString() As String
-		If CType(meStatus, Integer) > 0 Then
+		If meStatus > 0 Then
 			Return ToInt32().ToString()
 		Else
 			Return Nothing

@@ -55,7 +55,7 @@ Public Class Datef
 	''' </summary>
 	Public Function ToDate() As DateTime
 		Dim dDate As DateTime = Nothing
-		If CType(meStatus, Integer) > 0 Then
+		If meStatus > 0 Then
 			DateTime.TryParseExact(ByteConverter.ToHex(myBuffer), "yyyyMMdd", Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, dDate)
 		End If
 		Return dDate

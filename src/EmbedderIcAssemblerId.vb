@@ -55,7 +55,7 @@ Public Class EmbedderIcAssemblerId
 #End Region
 
 	Public Overrides Function ToString() As String
-		If CType(meStatus, Integer) > 0 Then
+		If meStatus > 0 Then
 			' Returns Nothing instead of hex text when the length was wrong.
 			Return ByteConverter.ToHex(myBuffer)
 		Else

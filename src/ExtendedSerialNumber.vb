@@ -52,33 +52,33 @@ Public Class ExtendedSerialNumber
 #Region "Data-Properties"
 	Public ReadOnly Property SerialNumber() As UInt32
 		Get
-			If CType(meStatus, Integer) > 0 Then Return ByteConverter.ToUInt32(ByteConverter.SubArray(myBuffer, 0, 4))
+			If meStatus > 0 Then Return ByteConverter.ToUInt32(ByteConverter.SubArray(myBuffer, 0, 4))
 			Return 0
 		End Get
 	End Property
 	''' <summary>Month of manufacture, 1 to 12</summary>
 	Public ReadOnly Property Month() As Integer
 		Get
-			If CType(meStatus, Integer) > 0 Then Return New BCDString(ByteConverter.SubArray(myBuffer, 4, 1)).ToInt32()
+			If meStatus > 0 Then Return New BCDString(ByteConverter.SubArray(myBuffer, 4, 1)).ToInt32()
 			Return 0
 		End Get
 	End Property
 	''' <summary>The last two digits of the year of manufacture</summary>
 	Public ReadOnly Property Year() As Integer
 		Get
-			If CType(meStatus, Integer) > 0 Then Return New BCDString(ByteConverter.SubArray(myBuffer, 5, 1)).ToInt32()
+			If meStatus > 0 Then Return New BCDString(ByteConverter.SubArray(myBuffer, 5, 1)).ToInt32()
 			Return 0
 		End Get
 	End Property
 	Public ReadOnly Property Type() As EquipmentType
 		Get
-			If CType(meStatus, Integer) > 0 Then Return New EquipmentType(ByteConverter.SubArray(myBuffer, 6, 1))
+			If meStatus > 0 Then Return New EquipmentType(ByteConverter.SubArray(myBuffer, 6, 1))
 			Return Nothing
 		End Get
 	End Property
 	Public ReadOnly Property ManufacturerCode() As ManufacturerCode
 		Get
-			If CType(meStatus, Integer) > 0 Then Return New ManufacturerCode(ByteConverter.SubArray(myBuffer, 7, 1))
+			If meStatus > 0 Then Return New ManufacturerCode(ByteConverter.SubArray(myBuffer, 7, 1))
 			Return Nothing
 		End Get
 	End Property

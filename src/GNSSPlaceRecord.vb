@@ -52,13 +52,13 @@ Public Class GNSSPlaceRecord
 #Region "Data-Properties"
 	Public ReadOnly Property TimeStamp() As TimeReal
 		Get
-			If CType(meStatus, Integer) > 0 Then Return New TimeReal(ByteConverter.SubArray(myBuffer, 0, 4))
+			If meStatus > 0 Then Return New TimeReal(ByteConverter.SubArray(myBuffer, 0, 4))
 			Return Nothing
 		End Get
 	End Property
 	Public ReadOnly Property GNSSAccuracy() As Integer
 		Get
-			If CType(meStatus, Integer) > 0 Then Return CInt(myBuffer(4))
+			If meStatus > 0 Then Return myBuffer(4)
 			Return 0
 		End Get
 	End Property
@@ -77,7 +77,7 @@ Public Class GNSSPlaceRecord
 	''' <summary>Nothing for an 11-byte record</summary>
 	Public ReadOnly Property VehicleOdometerValue() As OdometerShort
 		Get
-			If CType(meStatus, Integer) > 0 AndAlso myBuffer.Length = 14 Then Return New OdometerShort(ByteConverter.SubArray(myBuffer, 11, 3))
+			If meStatus > 0 AndAlso myBuffer.Length = 14 Then Return New OdometerShort(ByteConverter.SubArray(myBuffer, 11, 3))
 			Return Nothing
 		End Get
 	End Property
@@ -85,7 +85,7 @@ Public Class GNSSPlaceRecord
 
 	''' <summary>A signed 3-byte value in two's complement</summary>
 	Private Function GeoCoordinate(ByVal Offset As Integer) As Integer
-		If CType(meStatus, Integer) <= 0 Then Return 0
+		If meStatus <= 0 Then Return 0
 		Dim iValue As Integer = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, Offset, 3))
 		If iValue >= &H800000 Then iValue -= &H1000000
 		Return iValue

@@ -54,7 +54,7 @@ Public Class ManufacturerCode
 #End Region
 
 	Public Function ToInt32() As Integer
-		If CType(meStatus, Integer) > 0 Then
+		If meStatus > 0 Then
 			' 0 also stands for invalid data; use Status to tell them apart.
 			Return CInt(myBuffer(0))
 		Else
@@ -63,7 +63,7 @@ Public Class ManufacturerCode
 	End Function
 
 	Public Overrides Function ToString() As String
-		If CType(meStatus, Integer) > 0 Then
+		If meStatus > 0 Then
 			' The key is "Manufacturer_" plus two upper-case hex digits; for example, byte
 			' 0x1A gives "Manufacturer_1A".
 			Dim sText As String = Definitions.foStrings.GetString("Manufacturer_" & myBuffer(0).ToString("X2")) 'Text aus der String-Table holen

@@ -57,7 +57,7 @@ Public Class Name
 #Region "Data-Properties"
 	Public ReadOnly Property CodePage() As CodePage
 		Get
-			If CType(meStatus, Integer) > 0 Then
+			If meStatus > 0 Then
 				' A new CodePage object is built on every read.
 				Return New CodePage(ByteConverter.SubArray(myBuffer, 0, 1))
 			Else
@@ -68,7 +68,7 @@ Public Class Name
 #End Region
 
 	Public Overrides Function ToString() As String
-		If CType(meStatus, Integer) > 0 Then
+		If meStatus > 0 Then
 			' NUL characters are removed before Trim, because String.Trim does not treat them
 			' as white space.
 			Return Functions.GetString(CInt(myBuffer(0)), ByteConverter.SubArray(myBuffer, 1, 35)).Replace(Chr(0), "").Trim
@@ -78,7 +78,7 @@ Public Class Name
 	End Function
 
 	Public Overloads Function ToString(ByVal CodePage As Integer) As String
-		If CType(meStatus, Integer) > 0 Then
+		If meStatus > 0 Then
 			' The given code page replaces the one in byte 0; the text is still taken from
 			' bytes 1 to 35.
 			Return Functions.GetString(CodePage, ByteConverter.SubArray(myBuffer, 1, 35)).Replace(Chr(0), "").Trim

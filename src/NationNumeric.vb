@@ -54,7 +54,7 @@ Public Class NationNumeric
 #End Region
 
 	Public Function ToInt32() As Integer
-		If CType(meStatus, Integer) > 0 Then
+		If meStatus > 0 Then
 			' 0 is returned both for code 0x00 and for invalid data; use Status to tell them
 			' apart.
 			Return CInt(myBuffer(0))
@@ -64,7 +64,7 @@ Public Class NationNumeric
 	End Function
 
 	Public Overrides Function ToString() As String
-		If CType(meStatus, Integer) > 0 Then
+		If meStatus > 0 Then
 			Select Case myBuffer(0)
 				' Only these codes have their own table entry. The key uses two upper-case hex
 				' digits, so byte 0x0D gives "Nation_0D"; every other code shares

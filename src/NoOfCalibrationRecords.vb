@@ -55,7 +55,7 @@ Public Class NoOfCalibrationRecords
 #End Region
 
 	Public Function ToInt32() As Integer
-		If CType(meStatus, Integer) > 0 Then
+		If meStatus > 0 Then
 			' The whole buffer goes to ByteConverter.ToInt32. 0 is also returned for invalid
 			' data, so check Status.
 			Return ByteConverter.ToInt32(myBuffer)

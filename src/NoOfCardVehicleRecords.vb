@@ -54,7 +54,7 @@ Public Class NoOfCardVehicleRecords
 #End Region
 
 	Public Function ToInt32() As Integer
-		If CType(meStatus, Integer) > 0 Then
+		If meStatus > 0 Then
 			' The whole 2-byte buffer goes to ByteConverter.ToInt32. 0 is also returned for
 			' invalid data or before any buffer is set, so check Status.
 			Return ByteConverter.ToInt32(myBuffer)

@@ -54,7 +54,7 @@ Public Class NoOfEventsPerType
 #End Region
 
 	Public Function ToInt32() As Integer
-		If CType(meStatus, Integer) > 0 Then
+		If meStatus > 0 Then
 			' Range is 0 to 255. 0 is also returned for invalid data or before any buffer is
 			' set, so check Status to tell a zero count from a missing one.
 			Return CInt(myBuffer(0))

@@ -54,7 +54,7 @@ Public Class RegionNumeric
 #End Region
 
 	Public Function ToInt32() As Integer
-		If CType(meStatus, Integer) > 0 Then
+		If meStatus > 0 Then
 			' 0 is also returned for invalid data; use Status to tell it apart from region
 			' 0x00.
 			Return CInt(myBuffer(0))
@@ -64,7 +64,7 @@ Public Class RegionNumeric
 	End Function
 
 	Public Overloads Function ToString(ByVal Nation As Integer) As String
-		If CType(meStatus, Integer) > 0 Then
+		If meStatus > 0 Then
 			' Region 0x00 gets the same text whatever the nation.
 			If myBuffer(0) = &H0 Then
 				Return Definitions.foStrings.GetString("Region_00") 'Text aus der String-Table holen
