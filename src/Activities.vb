@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Represents the VuActivities with all activity records.
-''' Length: 17 up to 35547 bytes FREE_8 FREE_8 / 0x0011 - 0x8AFB
+''' Length: 17 up to 35547 bytes / 0x0011 - 0x8AFB
 ''' </summary>
 ''' <remarks></remarks>
 Public Class Activities

@@ -3,7 +3,6 @@ Option Explicit On
 Imports System.Text
 Imports GARTENIA.RSADecrypt
 Imports GARTENIA.Tacho.Definitions
-Imports BouncyCrypt = Org.BouncyCastle.Crypto
 
 
 '* <summary>
@@ -451,7 +450,6 @@ Public Class ECCSignature
 
 End Class
 
-
 '* <summary>
 '* Access to slot status; 1:Driver; 2:Co-Driver.
 '* </summary>
@@ -607,8 +605,6 @@ Public Class CardSlotsStatus
     End Property
 
 End Class
-
-#Region "New"
 
 '* <summary>
 '* Access to driver slot status.
@@ -782,11 +778,6 @@ Public Class DriverSlotStatus
 
 End Class
 
-#End Region
-
-
-#Region "New"
-
 '* <summary>
 '* Access to co-driver slot status.
 '* </summary>
@@ -958,10 +949,6 @@ Public Class CoDriverSlotStatus
     End Function
 
 End Class
-
-#End Region
-
-#Region "New"
 
 '* <summary>
 '* Collection of specific condition records in the card.
@@ -1210,8 +1197,6 @@ Public Class SpecificConditionRecord
     End Property
 
 End Class
-
-#End Region
 
 '* <summary>
 '* Access to event/fault record purpose.
@@ -1505,7 +1490,6 @@ Public Class SimilarEventsNumber
 
 End Class
 
-#Region "New"
 '* <summary>
 '* Access to manufacturer specific event/fault data.
 '* </summary>
@@ -1664,9 +1648,7 @@ Public Class ManufacturerSpecificEventFaultData
     End Property
 
 End Class
-#End Region
 
-#Region "New"
 '* <summary>
 '* Access to overspeed number.
 '* </summary>
@@ -1784,7 +1766,6 @@ Public Class OverspeedNumber
 
 
 End Class
-#End Region
 
 '* <summary>
 '* Access to D1/D2 status.

@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Represents the VuCompanyLocks.
-''' Length: records * 99 bytes (max 50*99 bytes = 4950 bytes) FREE_8 FREE_8 / 0x0012 - 0x1343
+''' Length: records * 99 bytes (max 50*99 bytes = 4950 bytes) / 0x0012 - 0x1343
 ''' </summary>
 ''' <remarks></remarks>
 Public Class VuCompanyLocksRecords

@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Represents the VuControlActivities with all activity records.
-''' Length: 31 or 32 ("...-Generation") * 1 + 1 byte (max 50 *(31 or 32)+1 bytes = 1551 or 1601 bytes) FREE_8 FREE_8 / 0x001E - 0x060C
+''' Length: 31 or 32 ("...-Generation") * 1 + 1 byte (max 50 *(31 or 32)+1 bytes = 1551 or 1601 bytes) / 0x001E - 0x060C
 ''' </summary>
 ''' <remarks></remarks>
 Public Class VuControlActivityRecords
