@@ -44,13 +44,13 @@ Public Class ApprovalNumber
 	''' <summary>Kopiert die Daten in den internen Buffer und setzt den Status auf Init</summary>
 	''' <param name="Buffer">Rohdaten, welche der Property zugewiesen werden sollen</param>
 	Private Sub SetBuffer(ByVal Buffer() As Byte)
-		' Only these two lengths are accepted; anything else gives status -1.
+		' Only these two lengths are accepted; anything else gives status Invalid.
 		If Buffer.Length = 8 Or Buffer.Length = 16 Then
 			myBuffer = Buffer
 			meStatus = Enumerations.Status.Init
 		Else
 			myBuffer = Nothing
-			meStatus = CType(-1, Enumerations.Status)
+			meStatus = Enumerations.Status.Invalid
 		End If
 
 		' The text is cleared so that text from an earlier buffer is never returned for a new

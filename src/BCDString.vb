@@ -38,13 +38,13 @@ Public Class BCDString
 
 	''' <summary>Kopiert die Daten in den internen Buffer und setzt den Status auf Init</summary>
 	Private Sub SetBuffer(ByVal Buffer() As Byte)
-		' At least 1 byte; any other length gives status -1.
+		' At least 1 byte; any other length gives status Invalid.
 		If Buffer.Length > 0 Then
 			myBuffer = Buffer
 			meStatus = Enumerations.Status.Init
 		Else
 			myBuffer = Nothing
-			meStatus = CType(-1, Enumerations.Status)
+			meStatus = Enumerations.Status.Invalid
 		End If
 	End Sub
 #End Region

@@ -41,13 +41,13 @@ Public Class CardActivityLengthRange
 	''' <summary>Kopiert die Daten in den internen Buffer und setzt den Status auf Init</summary>
 	''' <param name="Buffer">Rohdaten, welche der Property zugewiesen werden sollen</param>
 	Private Sub SetBuffer(ByVal Buffer() As Byte)
-		' Exactly 2 bytes; any other length gives status -1.
+		' Exactly 2 bytes; any other length gives status Invalid.
 		If Buffer.Length = 2 Then
 			myBuffer = Buffer
 			meStatus = Enumerations.Status.Init
 		Else
 			myBuffer = Nothing
-			meStatus = CType(-1, Enumerations.Status)
+			meStatus = Enumerations.Status.Invalid
 		End If
 	End Sub
 

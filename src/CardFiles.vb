@@ -1301,7 +1301,7 @@ Public Class EventFaultRecordPurpose
         If (Me.meStatus > Enumerations.Status.Empty) Then
 
             '* Value of event/fault record purpose from data.
-            Return (CInt(Me.myBuffer(0)))
+            Return (Me.myBuffer(0))
 
         Else
 
@@ -1477,7 +1477,7 @@ Public Class SimilarEventsNumber
         If (Me.meStatus > Enumerations.Status.Empty) Then
 
             '* Value of similar events number from data.
-            Return (CInt(Me.myBuffer(0)))
+            Return (Me.myBuffer(0))
 
         Else
 
@@ -1753,7 +1753,7 @@ Public Class OverspeedNumber
         If (Me.meStatus > Enumerations.Status.Empty) Then
 
             '* Value of overspeed number from data.
-            Return (CInt(Me.myBuffer(0)))
+            Return (Me.myBuffer(0))
 
         Else
 

@@ -41,14 +41,14 @@ Public Class CardPersonaliserID
 	''' <summary>Kopiert die Daten in den internen Buffer und setzt den Status auf Init</summary>
 	''' <param name="Buffer">Rohdaten, welche der Property zugewiesen werden sollen</param>
 	Private Sub SetBuffer(ByVal Buffer() As Byte)
-		' Exactly 1 byte, otherwise status -1. There is no decode step, so the methods check
+		' Exactly 1 byte, otherwise status Invalid. There is no decode step, so the methods check
 		' for a status above zero.
 		If Buffer.Length = 1 Then
 			myBuffer = Buffer
 			meStatus = Enumerations.Status.Init
 		Else
 			myBuffer = Nothing
-			meStatus = CType(-1, Enumerations.Status)
+			meStatus = Enumerations.Status.Invalid
 		End If
 	End Sub
 
@@ -57,7 +57,7 @@ Public Class CardPersonaliserID
 	Public Function ToInt32() As Integer
 		If meStatus > 0 Then
 			' Range is 0 to 255; 0 is also returned for invalid data.
-			Return CInt(myBuffer(0))
+			Return myBuffer(0)
 		Else
 			Return 0
 		End If

@@ -43,13 +43,13 @@ Public Class FullCardNumber
 
 	''' <summary>Kopiert die Daten in den internen Buffer und setzt den Status auf Init</summary>
 	Private Sub SetBuffer(ByVal Buffer() As Byte)
-		' Exactly 18 bytes; any other length gives status -1.
+		' Exactly 18 bytes; any other length gives status Invalid.
 		If Buffer.Length = 18 Then
 			myBuffer = Buffer
 			meStatus = Enumerations.Status.Init
 		Else
 			myBuffer = Nothing
-			meStatus = CType(-1, Enumerations.Status)
+			meStatus = Enumerations.Status.Invalid
 		End If
 	End Sub
 

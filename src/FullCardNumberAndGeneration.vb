@@ -56,8 +56,8 @@ Public Class FullCardNumberAndGeneration
 			meStatus = Enumerations.Status.Init
 		Else
 			myBuffer = Nothing
-			' -1 marks a wrong length, so Expand decodes nothing.
-			meStatus = CType(-1, Enumerations.Status)
+			' Invalid marks a wrong length, so Expand decodes nothing.
+			meStatus = Enumerations.Status.Invalid
 		End If
 		moCardType = Nothing
 		moCardIssuingMemberState = Nothing

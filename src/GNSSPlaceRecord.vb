@@ -38,13 +38,13 @@ Public Class GNSSPlaceRecord
 
 	''' <summary>Kopiert die Daten in den internen Buffer und setzt den Status auf Init</summary>
 	Private Sub SetBuffer(ByVal Buffer() As Byte)
-		' 11 or 14 bytes; any other length gives status -1.
+		' 11 or 14 bytes; any other length gives status Invalid.
 		If Buffer.Length = 11 Or Buffer.Length = 14 Then
 			myBuffer = Buffer
 			meStatus = Enumerations.Status.Init
 		Else
 			myBuffer = Nothing
-			meStatus = CType(-1, Enumerations.Status)
+			meStatus = Enumerations.Status.Invalid
 		End If
 	End Sub
 #End Region

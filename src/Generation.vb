@@ -38,20 +38,20 @@ Public Class Generation
 
 	''' <summary>Kopiert die Daten in den internen Buffer und setzt den Status auf Init</summary>
 	Private Sub SetBuffer(ByVal Buffer() As Byte)
-		' Exactly 1 byte; any other length gives status -1.
+		' Exactly 1 byte; any other length gives status Invalid.
 		If Buffer.Length = 1 Then
 			myBuffer = Buffer
 			meStatus = Enumerations.Status.Init
 		Else
 			myBuffer = Nothing
-			meStatus = CType(-1, Enumerations.Status)
+			meStatus = Enumerations.Status.Invalid
 		End If
 	End Sub
 #End Region
 
 	Public Function ToInt32() As Integer
 		If meStatus > 0 Then
-			Return CInt(myBuffer(0))
+			Return myBuffer(0)
 		Else
 			Return 0
 		End If

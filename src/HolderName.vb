@@ -45,14 +45,14 @@ Public Class HolderName
 	''' <summary>Kopiert die Daten in den internen Buffer und setzt den Status auf Init</summary>
 	''' <param name="Buffer">Rohdaten, welche der Property zugewiesen werden sollen</param>
 	Private Sub SetBuffer(ByVal Buffer() As Byte)
-		' Exactly 72 bytes are required; any other length gives status -1 and leaves both
+		' Exactly 72 bytes are required; any other length gives status Invalid and leaves both
 		' names Nothing.
 		If Buffer.Length = 72 Then
 			myBuffer = Buffer
 			meStatus = Enumerations.Status.Init
 		Else
 			myBuffer = Nothing
-			meStatus = CType(-1, Enumerations.Status)
+			meStatus = Enumerations.Status.Invalid
 		End If
 
 		' Both names are cleared so that a new buffer never returns names decoded from the

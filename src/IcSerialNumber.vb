@@ -41,14 +41,14 @@ Public Class IcSerialNumber
 	''' <summary>Kopiert die Daten in den internen Buffer und setzt den Status auf Init</summary>
 	''' <param name="Buffer">Rohdaten, welche der Property zugewiesen werden sollen</param>
 	Private Sub SetBuffer(ByVal Buffer() As Byte)
-		' Exactly 4 bytes, otherwise status -1. The bytes are never decoded further, so
+		' Exactly 4 bytes, otherwise status Invalid. The bytes are never decoded further, so
 		' validity is simply a status above zero.
 		If Buffer.Length = 4 Then
 			myBuffer = Buffer
 			meStatus = Enumerations.Status.Init
 		Else
 			myBuffer = Nothing
-			meStatus = CType(-1, Enumerations.Status)
+			meStatus = Enumerations.Status.Invalid
 		End If
 	End Sub
 

@@ -41,13 +41,13 @@ Public Class ManufacturerCode
 	''' <summary>Kopiert die Daten in den internen Buffer und setzt den Status auf Init</summary>
 	''' <param name="Buffer">Rohdaten, welche der Property zugewiesen werden sollen</param>
 	Private Sub SetBuffer(ByVal Buffer() As Byte)
-		' Exactly 1 byte; any other length gives status -1, and ToString then returns Nothing.
+		' Exactly 1 byte; any other length gives status Invalid, and ToString then returns Nothing.
 		If Buffer.Length = 1 Then
 			myBuffer = Buffer
 			meStatus = Enumerations.Status.Init
 		Else
 			myBuffer = Nothing
-			meStatus = CType(-1, Enumerations.Status)
+			meStatus = Enumerations.Status.Invalid
 		End If
 	End Sub
 
@@ -56,7 +56,7 @@ Public Class ManufacturerCode
 	Public Function ToInt32() As Integer
 		If meStatus > 0 Then
 			' 0 also stands for invalid data; use Status to tell them apart.
-			Return CInt(myBuffer(0))
+			Return myBuffer(0)
 		Else
 			Return 0
 		End If

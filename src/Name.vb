@@ -48,7 +48,7 @@ Public Class Name
 			meStatus = Enumerations.Status.Init
 		Else
 			myBuffer = Nothing
-			meStatus = CType(-1, Enumerations.Status)
+			meStatus = Enumerations.Status.Invalid
 		End If
 	End Sub
 
@@ -71,7 +71,7 @@ Public Class Name
 		If meStatus > 0 Then
 			' NUL characters are removed before Trim, because String.Trim does not treat them
 			' as white space.
-			Return Functions.GetString(CInt(myBuffer(0)), ByteConverter.SubArray(myBuffer, 1, 35)).Replace(Chr(0), "").Trim
+			Return Functions.GetString(myBuffer(0), ByteConverter.SubArray(myBuffer, 1, 35)).Replace(Chr(0), "").Trim
 		Else
 			Return Nothing
 		End If

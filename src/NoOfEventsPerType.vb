@@ -41,13 +41,13 @@ Public Class NoOfEventsPerType
 	''' <summary>Kopiert die Daten in den internen Buffer und setzt den Status auf Init</summary>
 	''' <param name="Buffer">Rohdaten, welche der Property zugewiesen werden sollen</param>
 	Private Sub SetBuffer(ByVal Buffer() As Byte)
-		' Exactly 1 byte; any other length gives status -1.
+		' Exactly 1 byte; any other length gives status Invalid.
 		If Buffer.Length = 1 Then
 			myBuffer = Buffer
 			meStatus = Enumerations.Status.Init
 		Else
 			myBuffer = Nothing
-			meStatus = CType(-1, Enumerations.Status)
+			meStatus = Enumerations.Status.Invalid
 		End If
 	End Sub
 
@@ -57,7 +57,7 @@ Public Class NoOfEventsPerType
 		If meStatus > 0 Then
 			' Range is 0 to 255. 0 is also returned for invalid data or before any buffer is
 			' set, so check Status to tell a zero count from a missing one.
-			Return CInt(myBuffer(0))
+			Return myBuffer(0)
 		Else
 			Return 0
 		End If

@@ -42,13 +42,13 @@ Public Class NoOfSpecificConditionRecords
 	''' <param name="Buffer">Rohdaten, welche der Property zugewiesen werden sollen</param>
 	Private Sub SetBuffer(ByVal Buffer() As Byte)
 		' Any non-empty length is accepted, so the caller decides the field width; only an
-		' empty array gets status -1.
+		' empty array gets status Invalid.
 		If Buffer.Length >= 1 Then
 			myBuffer = Buffer
 			meStatus = Enumerations.Status.Init
 		Else
 			myBuffer = Nothing
-			meStatus = CType(-1, Enumerations.Status)
+			meStatus = Enumerations.Status.Invalid
 		End If
 	End Sub
 

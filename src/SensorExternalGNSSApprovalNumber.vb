@@ -45,13 +45,13 @@ Public Class SensorExternalGNSSApprovalNumber
 	''' <summary>Kopiert die Daten in den internen Buffer und setzt den Status auf Init</summary>
 	''' <param name="Buffer">Rohdaten, welche der Property zugewiesen werden sollen</param>
 	Private Sub SetBuffer(ByVal Buffer() As Byte)
-		' Only 16 bytes are accepted; unlike ApprovalNumber, the 8-byte form gives status -1.
+		' Only 16 bytes are accepted; unlike ApprovalNumber, the 8-byte form gives status Invalid.
 		If Buffer.Length = 16 Then
 			myBuffer = Buffer
 			meStatus = Enumerations.Status.Init
 		Else
 			myBuffer = Nothing
-			meStatus = CType(-1, Enumerations.Status)
+			meStatus = Enumerations.Status.Invalid
 		End If
 
 		' The text is cleared so that text from an earlier buffer never survives a new

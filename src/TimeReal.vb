@@ -52,7 +52,7 @@ Public Class TimeReal
 			meStatus = Enumerations.Status.Init
 		Else
 			myBuffer = Nothing
-			meStatus = CType(-1, Enumerations.Status)
+			meStatus = Enumerations.Status.Invalid
 		End If
 
 		miTimeReal = 0
