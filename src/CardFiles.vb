@@ -527,7 +527,7 @@ Public Class CardSlotsStatus
     Private Sub SetBuffer(ByVal Buffer As Byte())
 
         '* Check data length.
-        If (Buffer.Length = 1) Then
+        If (Buffer.Length = cn_CardSlotsStatus_Length) Then
 
             '* Save slot status; 1:Driver; 2:Co-Driver data.
             Me.myBuffer = Buffer

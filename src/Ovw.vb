@@ -648,7 +648,7 @@ Public Class Overview
                     iNumberOfLocks = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, iPosition, 1))
                     iLength = 1 + (iNumberOfLocks * cn_VuControlActivityRecord_Length)
                     moVuControlActivityData = New VuControlActivityData(ByteConverter.SubArray(myBuffer, iPosition, iLength))
-                    moVuControlActivityData.TrepID = CInt(miTrepID)
+                    moVuControlActivityData.TrepID = miTrepID
                     iPosition += iLength
 
                     ' With too few bytes left the signature stays Nothing, and Check then
@@ -711,7 +711,7 @@ Public Class Overview
 
             iLoadedPosition = oVu.GetDataFromRecordArray(RecordType.VuControlAvtivity, iLoadedPosition, True, aData)
             moVuControlActivityData = New VuControlActivityData(aData)
-            moVuControlActivityData.TrepID = CInt(miTrepID)
+            moVuControlActivityData.TrepID = miTrepID
             ' This is the offset just past the control activity array and becomes the end of
             ' the signed range used by Check.
             miEndSignData = iLoadedPosition
@@ -894,7 +894,7 @@ Public Class VuDownloadablePeriod
     End Property
 
     Private Sub SetBuffer(ByVal Buffer() As Byte)
-        If Buffer.Length = 8 Then
+        If Buffer.Length = cn_VuDownloadablePeriod_Length Then
             myBuffer = Buffer
             meStatus = Status.OK
         Else
@@ -963,7 +963,7 @@ Public Class VuDownloadActivityData
     End Property
 
     Private Sub SetBuffer(ByVal Buffer() As Byte)
-        If Buffer.Length = 58 Or Buffer.Length = 59 Then
+        If Buffer.Length = cn_VuDownloadActivityData_Length Or Buffer.Length = 59 Then
             myBuffer = Buffer
             meStatus = Status.OK
         Else
@@ -983,7 +983,7 @@ Public Class VuDownloadActivityData
             ' Both layouts fill FullCardNumber from the first 18 bytes at offset 4. Only the
             ' 59-byte form also fills FullCardNumberAndGeneration and moves the name to offset
             ' 23.
-            If Buffer.Length = 58 Then
+            If Buffer.Length = cn_VuDownloadActivityData_Length Then
                 moCompanyOrWorkshopName = New Name(ByteConverter.SubArray(myBuffer, 22, 36))
             ElseIf Buffer.Length = 59 Then
                 moFullCardNumberAndGeneration = New FullCardNumberAndGeneration(ByteConverter.SubArray(myBuffer, 4, 19))

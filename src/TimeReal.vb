@@ -47,7 +47,7 @@ Public Class TimeReal
 	Private Sub SetBuffer(ByVal Buffer() As Byte)
 		' Exactly 4 bytes. The cached values are reset so that a new buffer is always decoded
 		' afresh.
-		If Buffer.Length = 4 Then
+		If Buffer.Length = cn_TimeReal_Length Then
 			myBuffer = Buffer
 			meStatus = Enumerations.Status.Init
 		Else

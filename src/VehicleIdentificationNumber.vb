@@ -33,7 +33,7 @@ Public Class VehicleIdentificationNumber
     Private Sub SetBuffer(Buffer As Byte())
         ' Requires exactly 17 bytes; any other length clears the buffer. The cached text is
         ' dropped either way, so a number from an earlier buffer is never returned.
-        If Buffer.Length = 17 Then
+        If Buffer.Length = cn_VehicleIdentificationNumber_Length Then
             Me.myBuffer = Buffer
             meStatus = Status.Parital
         Else

@@ -43,7 +43,7 @@ Public Class VehicleRegistrationIdentification
   ''' buffer on next access.
   ''' </summary>
   Private Sub SetBuffer(ByVal Buffer As Byte())
-    If Buffer.Length = 15 Then
+    If Buffer.Length = cn_VehicleRegistrationIdentificationStructure_Length Then
       myBuffer = Buffer
       meStatus = Enumerations.Status.Valid
     Else
@@ -67,7 +67,7 @@ Public Class VehicleRegistrationIdentification
     If meStatus = Enumerations.Status.Valid Then
       'Dekodierung
       moVehicleRegistrationNation = New NationNumeric(ByteConverter.SubArray(myBuffer, 0, 1))
-      If Buffer.Length = 15 Then
+      If Buffer.Length = cn_VehicleRegistrationIdentificationStructure_Length Then
         moVehicleRegistrationNumber = New VehicleRegistrationNumber(ByteConverter.SubArray(myBuffer, 1, 14))
       End If
       'Setzt Status auf Geparst

@@ -80,8 +80,8 @@ Public Sub New(ByVal Buffer() As Byte)
             Else
                 ' Otherwise byte 0 is skipped and records are 98 bytes each, e.g. 1 + 2 * 98 =
                 ' 197 bytes give records at offsets 1 and 99.
-                For Offset As Integer = 1 To myBuffer.Length - 1 Step 98
-                    Dim loVuCompanyLocksRecord As New VuCompanyLocksRecord(ByteConverter.SubArray(myBuffer, Offset, 98))
+                For Offset As Integer = 1 To myBuffer.Length - 1 Step cn_VuCompanyLocksRecord_Length
+                    Dim loVuCompanyLocksRecord As New VuCompanyLocksRecord(ByteConverter.SubArray(myBuffer, Offset, cn_VuCompanyLocksRecord_Length))
                     moVuCompanyLocksRecords.Add(loVuCompanyLocksRecord)
                 Next
             End If

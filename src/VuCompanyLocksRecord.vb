@@ -44,7 +44,7 @@ End Property
 Private Sub SetBuffer(ByVal Buffer() As Byte)
 ' Only the two record sizes are accepted: 98 bytes for the first generation and 99 for
 ' the second. Any other length leaves every property Nothing.
-If (Buffer.Length = 98) Or (Buffer.Length = 99) Then
+If (Buffer.Length = cn_VuCompanyLocksRecord_Length) Or (Buffer.Length = 99) Then
 myBuffer = Buffer
 meStatus = Enumerations.Status.Valid_Data_Set
 Else

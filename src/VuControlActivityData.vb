@@ -8,7 +8,7 @@ Public Class VuControlActivityData
     Private myBuffer() As Byte
     Private meStatus As Enumerations.Status
     ''' <summary>
-    ''' A plain Integer; Expand compares it against 33 to choose the record layout.
+    ''' A plain Integer; Expand compares it against TrepID_Overview2 to choose the record layout.
     ''' </summary>
     Private miTrepID As Integer
     Private moVuControlActivityRecords As VuControlActivityRecords
@@ -68,9 +68,9 @@ Public Class VuControlActivityData
     Private Sub Expand()
         If (meStatus = Enumerations.Status.Valid_Data_Set) Then
             moVuControlActivityRecords = New VuControlActivityRecords()
-            ' For TrepID 33 the 32-byte records lie back to back from offset 0, e.g. 64 bytes
+            ' For TrepID_Overview2 the 32-byte records lie back to back from offset 0, e.g. 64 bytes
             ' give 2 records. A buffer of one byte or less yields none.
-            If miTrepID = 33 Then
+            If miTrepID = Enumerations.DigitalTREP.TrepID_Overview2 Then
                 If (myBuffer.Length > 1) Then
                     For Offset As Integer = 0 To myBuffer.Length - 1 Step 32
                         Dim loVuControlActivityRecord As New VuControlActivityRecord(ByteConverter.SubArray(myBuffer, Offset, 32))
@@ -80,8 +80,8 @@ Public Class VuControlActivityData
             Else
                 ' Otherwise byte 0 is skipped and records are 31 bytes each, e.g. 1 + 3 * 31 =
                 ' 94 bytes give offsets 1, 32 and 63.
-                For Offset As Integer = 1 To myBuffer.Length - 1 Step 31
-                    Dim loVuControlActivityRecord As New VuControlActivityRecord(ByteConverter.SubArray(myBuffer, Offset, 31))
+                For Offset As Integer = 1 To myBuffer.Length - 1 Step cn_VuControlActivityRecord_Length
+                    Dim loVuControlActivityRecord As New VuControlActivityRecord(ByteConverter.SubArray(myBuffer, Offset, cn_VuControlActivityRecord_Length))
                     moVuControlActivityRecords.Add(loVuControlActivityRecord)
                 Next
             End If

@@ -42,7 +42,7 @@ End Property
 Private Sub SetBuffer(ByVal Buffer() As Byte)
         ' The generation is chosen only by length: 31 bytes for the first, 32 for the second.
         ' Any other length leaves every field Nothing.
-        If (Buffer.Length = 31) Or (Buffer.Length = 32) Then
+        If (Buffer.Length = cn_VuControlActivityRecord_Length) Or (Buffer.Length = 32) Then
             myBuffer = Buffer
             meStatus = Enumerations.Status.Valid_Data_Set
         Else
@@ -67,7 +67,7 @@ Private Sub Expand()
             moControlCardNumber = New FullCardNumber(ByteConverter.SubArray(myBuffer, 5, 18))
 
             ' In 31-byte records the download period begins at byte 23 and ends at byte 27.
-            If Buffer.Length = 31 Then
+            If Buffer.Length = cn_VuControlActivityRecord_Length Then
                 moDownloadPeriodBeginTime = New TimeReal(ByteConverter.SubArray(myBuffer, 23, 4))
                 moDownloadPeriodEndTime = New TimeReal(ByteConverter.SubArray(myBuffer, 27, 4))
             ElseIf Buffer.Length = 32 Then
