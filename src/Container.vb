@@ -243,13 +243,13 @@ Public Class Container
   ' Container Expand
   ' --------- ------
   Private Sub Expand()
-    Dim AllowRead2GenB As Boolean = True
+    Dim bAllowRead2Gen As Boolean = True
     ' Order matters: the raw card test on bytes 0, 1 and 3 runs first, so a card file is read as
     ' a card even if bytes 4 and 5 match a vehicle-unit marker.
     If meStatus = Enumerations.Status.Initialized Then
       ' The registry is read once per buffer, since later calls find the status already
       ' Expandet.
-      AllowRead2GenB = AllowRead2Gen()
+      bAllowRead2Gen = AllowRead2Gen()
       ' Fahrerkarte
       If ((myBuffer(0) = &H0 And myBuffer(1) = &H2 And _
            myBuffer(3) = &H0) Or _
@@ -296,7 +296,7 @@ Public Class Container
 
       ' With Read2Gen disabled, these markers fall through to the remaining tests and end in
       ' ErrorUnknownFormat unless one of them matches.
-      If myBuffer(4) = &H76 And AllowRead2GenB And (myBuffer(5) = &H21 Or myBuffer(5) = &H22 Or _
+      If myBuffer(4) = &H76 And bAllowRead2Gen And (myBuffer(5) = &H21 Or myBuffer(5) = &H22 Or _
                                 myBuffer(5) = &H23 Or myBuffer(5) = &H24 Or _
                                 myBuffer(5) = &H25) Then
         moVU = New VU
@@ -320,7 +320,7 @@ Public Class Container
         Exit Sub
       End If
 
-      If myBuffer(0) = &H76 And AllowRead2GenB And (myBuffer(1) = &H21 Or myBuffer(1) = &H22 Or _
+      If myBuffer(0) = &H76 And bAllowRead2Gen And (myBuffer(1) = &H21 Or myBuffer(1) = &H22 Or _
                                 myBuffer(1) = &H23 Or myBuffer(1) = &H24 Or _
                                 myBuffer(1) = &H25) Then
         moVU = New VU
