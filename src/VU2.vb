@@ -188,10 +188,10 @@ Public Class VU2
 		' PublicPoint is hex: the first byte (two characters) is skipped, then X and Y follow,
 		' each half of the remaining characters.
 		Dim iCoordinateLength As Integer = (oCert.PublicPoint.Length - 2) \ 2
-		Dim byX As Byte() = FromHex(oCert.PublicPoint.Substring(2, iCoordinateLength))
-		Dim byY As Byte() = FromHex(oCert.PublicPoint.Substring(2 + iCoordinateLength, iCoordinateLength))
-		Dim byData As Byte() = FromHex(sSignData)
-		Dim bySig As Byte() = FromHex(sSignature)
+		Dim byX As Byte() = ByteConverter.FromHex(oCert.PublicPoint.Substring(2, iCoordinateLength))
+		Dim byY As Byte() = ByteConverter.FromHex(oCert.PublicPoint.Substring(2 + iCoordinateLength, iCoordinateLength))
+		Dim byData As Byte() = ByteConverter.FromHex(sSignData)
+		Dim bySig As Byte() = ByteConverter.FromHex(sSignature)
 		Return Verify(byX, byY, sId, byData, bySig)
 	End Function
 
@@ -306,14 +306,8 @@ Public Class VU2
            Return verifier.VerifySignature(signatureData)
 	End Function
 
-       Private Shared Function FromHex(ByVal hex As String) As Byte()
-           ' Two hex digits make one byte, so "7F21" gives {&H7F, &H21}. A string of odd length
-           ' makes Substring throw.
-           Return Enumerable.Range(0, hex.Length).Where(Function(x) x Mod 2 = 0).Select(Function(x) Convert.ToByte(hex.Substring(x, 2), 16)).ToArray
-       End Function
-
 	Private Shared Function GetDomainParameterIdentifier(ByVal hex As String) As String
-		Return ASN1ObjectIdentifier(FromHex(hex))
+		Return ASN1ObjectIdentifier(ByteConverter.FromHex(hex))
 	End Function
 
 	Private Shared Function ASN1ObjectIdentifier(ByVal bytes() As Byte) As String
