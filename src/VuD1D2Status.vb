@@ -27,17 +27,17 @@ Public Class VuD1D2Status
     Private Sub SetBuffer(ByVal Buffer As Byte())
         If Buffer.Length > 0 Then
             myBuffer = Buffer
-            meStatus = meStatus.Valid
+            meStatus = Enumerations.Status.Valid
         Else
             myBuffer = Nothing
-            meStatus = meStatus.NotValid
+            meStatus = Enumerations.Status.NotValid
         End If
         moVuD1D2StatusRecords = Nothing
         moSignature = Nothing
     End Sub
 
     Private Sub Expand()
-        If meStatus = meStatus.Valid Then
+        If meStatus = Enumerations.Status.Valid Then
             moVuD1D2StatusRecords = New VuD1D2StatusRecords
             Dim o As VuD1D2StatusRecord
             ' Records start after the 4-byte header, whose last 2 bytes count them, 5 bytes
@@ -52,7 +52,7 @@ Public Class VuD1D2Status
             If iEnd + cn_Signature_Length <= myBuffer.Length Then
                 moSignature = New Signature(ByteConverter.SubArray(myBuffer, iEnd, cn_Signature_Length))
             End If
-            meStatus = meStatus.DataAvailable
+            meStatus = Enumerations.Status.DataAvailable
         End If
     End Sub
 
@@ -78,14 +78,14 @@ Public Class VuD1D2Status
         ' later read.
         Expand()
         If moSignature Is Nothing Then
-            meStatus = meStatus.NoSignature
+            meStatus = Enumerations.Status.NoSignature
         Else
             ' The signed span runs from offset 2 up to the final 128 bytes. For example, a
             ' 200-byte buffer signs bytes 2 to 71 (70 bytes).
             If moSignature.Check(ByteConverter.SubArray(myBuffer, 2, myBuffer.Length - cn_Signature_Length - 2), MemberStateCertificate, EquipmentCertificate) = True Then
-                meStatus = meStatus.SignatureValid
+                meStatus = Enumerations.Status.SignatureValid
             Else
-                meStatus = meStatus.SignatureNotValid
+                meStatus = Enumerations.Status.SignatureNotValid
             End If
         End If
     End Sub

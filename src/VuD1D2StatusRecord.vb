@@ -35,10 +35,10 @@ Public Class VuD1D2StatusRecord
         ' NotValid, and both getters then return Nothing.
         If Buffer.Length = 5 Then
             myBuffer = Buffer
-            meStatus = meStatus.Valid
+            meStatus = Enumerations.Status.Valid
         Else
             myBuffer = Nothing
-            meStatus = meStatus.NotValid
+            meStatus = Enumerations.Status.NotValid
         End If
         moD1D2Status = Nothing
         moDateTimeOfStateChange = Nothing
@@ -47,10 +47,10 @@ Public Class VuD1D2StatusRecord
     Private Sub Expand()
         ' Decodes only once. After that, DataAvailable makes the getters return the cached
         ' values.
-        If meStatus = meStatus.Valid Then
+        If meStatus = Enumerations.Status.Valid Then
             moD1D2Status = New D1D2Status(ByteConverter.SubArray(myBuffer, 0, 1))
             moDateTimeOfStateChange = New TimeReal(ByteConverter.SubArray(myBuffer, 1, 4))
-            meStatus = meStatus.DataAvailable
+            meStatus = Enumerations.Status.DataAvailable
         End If
     End Sub
 

@@ -35,10 +35,10 @@ Public Class VuEngineSpeedHistogramRecord
     Private Sub SetBuffer(ByVal Buffer As Byte())
         If Buffer.Length = 58 Then
             myBuffer = Buffer
-            meStatus = meStatus.Valid
+            meStatus = Enumerations.Status.Valid
         Else
             myBuffer = Nothing
-            meStatus = meStatus.NotValid
+            meStatus = Enumerations.Status.NotValid
         End If
         ' The cached fields are cleared so that a new buffer is decoded afresh on the next
         ' access.
@@ -48,13 +48,13 @@ Public Class VuEngineSpeedHistogramRecord
     End Sub
 
     Private Sub Expand()
-        If meStatus = meStatus.Valid Then
+        If meStatus = Enumerations.Status.Valid Then
             moDriverCardNumber = New FullCardNumber(ByteConverter.SubArray(myBuffer, 0, 18))
             moCardInsertionTime = New TimeReal(ByteConverter.SubArray(myBuffer, 18, 4))
             moCardWithdrawalTime = New TimeReal(ByteConverter.SubArray(myBuffer, 22, 4))
             ' Once the status is DataAvailable, later calls skip decoding, so the fields are
             ' built only once for each buffer.
-            meStatus = meStatus.DataAvailable
+            meStatus = Enumerations.Status.DataAvailable
         End If
     End Sub
 

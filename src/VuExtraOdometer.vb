@@ -28,17 +28,17 @@ Public Class VuExtraOdometer
     Private Sub SetBuffer(ByVal Buffer As Byte())
         If Buffer.Length > 0 Then
             myBuffer = Buffer
-            meStatus = meStatus.Valid
+            meStatus = Enumerations.Status.Valid
         Else
             myBuffer = Nothing
-            meStatus = meStatus.NotValid
+            meStatus = Enumerations.Status.NotValid
         End If
         moVuOdometerData = Nothing
         moSignature = Nothing
     End Sub
 
     Private Sub Expand()
-        If meStatus = meStatus.Valid Then
+        If meStatus = Enumerations.Status.Valid Then
             Dim i As Integer = 2
             Dim record_no As Integer = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, i, 2))
             i += 2
@@ -58,7 +58,7 @@ Public Class VuExtraOdometer
                 moSignature = New Signature(ByteConverter.SubArray(myBuffer, i, cn_Signature_Length))
             End If
 
-            meStatus = meStatus.DataAvailable
+            meStatus = Enumerations.Status.DataAvailable
         End If
     End Sub
 
@@ -82,14 +82,14 @@ Public Class VuExtraOdometer
     Public Overrides Sub Check(ByVal MemberStateCertificate As Certificate, ByVal EquipmentCertificate As Certificate)
         Expand()
         If moSignature Is Nothing Then
-            meStatus = meStatus.NoSignature
+            meStatus = Enumerations.Status.NoSignature
         Else
             ' The signed span is fixed by the buffer length, from offset 2 up to the last 128
             ' bytes, whatever the record count says.
             If moSignature.Check(ByteConverter.SubArray(myBuffer, 2, myBuffer.Length - cn_Signature_Length - 2), MemberStateCertificate, EquipmentCertificate) = True Then
-                meStatus = meStatus.SignatureValid
+                meStatus = Enumerations.Status.SignatureValid
             Else
-                meStatus = meStatus.SignatureNotValid
+                meStatus = Enumerations.Status.SignatureNotValid
             End If
         End If
     End Sub

@@ -36,16 +36,16 @@ Public Class VuOdometerData
         ' VuOdometerRecords then returns Nothing rather than an empty collection.
         If Buffer.Length > 0 Then
             myBuffer = Buffer
-            meStatus = meStatus.Valid
+            meStatus = Enumerations.Status.Valid
         Else
             myBuffer = Nothing
-            meStatus = meStatus.NotValid
+            meStatus = Enumerations.Status.NotValid
         End If
         moVuOdometerRecords = Nothing
     End Sub
 
     Private Sub Expand()
-        If meStatus = meStatus.Valid Then
+        If meStatus = Enumerations.Status.Valid Then
             moVuOdometerRecords = New VuOdometerRecords
             Dim o As VuOdometerRecord
             ' One record for every 8 bytes from offset 0. If the length is not a multiple of
@@ -54,7 +54,7 @@ Public Class VuOdometerData
                 o = New VuOdometerRecord(ByteConverter.SubArray(myBuffer, i, 8))
                 moVuOdometerRecords.Add(o)
             Next
-            meStatus = meStatus.DataAvailable
+            meStatus = Enumerations.Status.DataAvailable
         End If
     End Sub
 

@@ -37,10 +37,10 @@ Public Class VuOdometerRecord
         ' getters then return Nothing.
         If Buffer.Length = 8 Then
             myBuffer = Buffer
-            meStatus = meStatus.Valid
+            meStatus = Enumerations.Status.Valid
         Else
             myBuffer = Nothing
-            meStatus = meStatus.NotValid
+            meStatus = Enumerations.Status.NotValid
         End If
         moOdometerTime = Nothing
         moOdometerValue = Nothing
@@ -48,10 +48,10 @@ Public Class VuOdometerRecord
 
     Private Sub Expand()
         ' Decodes only once, on the first getter call after a buffer is set.
-        If meStatus = meStatus.Valid Then
+        If meStatus = Enumerations.Status.Valid Then
             moOdometerTime = New TimeReal(ByteConverter.SubArray(myBuffer, 0, 4))
             moOdometerValue = New OdometerLong(ByteConverter.SubArray(myBuffer, 4, 4))
-            meStatus = meStatus.DataAvailable
+            meStatus = Enumerations.Status.DataAvailable
         End If
     End Sub
 

@@ -63,10 +63,10 @@ Public Class VuUnknownTrep
         ' bytes.
         If Buffer.Length > 0 Then
             myBuffer = Buffer
-            meStatus = meStatus.Valid
+            meStatus = Enumerations.Status.Valid
         Else
             myBuffer = Nothing
-            meStatus = meStatus.NotValid
+            meStatus = Enumerations.Status.NotValid
         End If
     End Sub
 
