@@ -39,13 +39,13 @@ Public Class VuD1D2Status
     Private Sub Expand()
         If meStatus = Enumerations.Status.Valid Then
             moVuD1D2StatusRecords = New VuD1D2StatusRecords
-            Dim o As VuD1D2StatusRecord
+            Dim oVuD1D2StatusRecord As VuD1D2StatusRecord
             ' Records start after the 4-byte header, whose last 2 bytes count them, 5 bytes
             ' each. For example, a count of 2 gives records at offsets 4 and 9.
             Dim iEnd As Integer = 4 + ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, 2, 2)) * 5
             For i As Integer = 4 To iEnd - 1 Step 5
-                o = New VuD1D2StatusRecord(ByteConverter.SubArray(myBuffer, i, 5))
-                moVuD1D2StatusRecords.Add(o)
+                oVuD1D2StatusRecord = New VuD1D2StatusRecord(ByteConverter.SubArray(myBuffer, i, 5))
+                moVuD1D2StatusRecords.Add(oVuD1D2StatusRecord)
             Next
             ' The 128-byte signature follows the records. Without it the signature stays
             ' Nothing and Check reports NoSignature.

@@ -40,17 +40,18 @@ Public Class VuExtraOdometer
     Private Sub Expand()
         If meStatus = Enumerations.Status.Valid Then
             Dim i As Integer = 2
-            Dim record_no As Integer = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, i, 2))
+            Dim iNumberOfRecords As Integer = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, i, 2))
             i += 2
 
             ' A count larger than the buffer holds is cut down to whole 8-byte records. For
-            ' example, count 10 in a 50-byte buffer leaves 46 bytes, so n = 40 (5 records).
-            Dim n As Integer = record_no * 8
-            If n > myBuffer.Length - i Then
-                n = (Math.Max(0, myBuffer.Length - i) \ 8) * 8
+            ' example, count 10 in a 50-byte buffer leaves 46 bytes, so iLength = 40 (5
+            ' records).
+            Dim iLength As Integer = iNumberOfRecords * 8
+            If iLength > myBuffer.Length - i Then
+                iLength = (Math.Max(0, myBuffer.Length - i) \ 8) * 8
             End If
-            moVuOdometerData = New VuOdometerData(ByteConverter.SubArray(myBuffer, i, n))
-            i += n
+            moVuOdometerData = New VuOdometerData(ByteConverter.SubArray(myBuffer, i, iLength))
+            i += iLength
 
             ' The signature is taken only if 128 bytes remain after the records. Otherwise it
             ' stays Nothing and Check reports NoSignature.

@@ -40,18 +40,18 @@ Public Class VuExtraSpeed
     Private Sub Expand()
         If meStatus = Enumerations.Status.Valid Then
             Dim i As Integer = 2
-            Dim record_no As Integer = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, i, 2))
+            Dim iNumberOfRecords As Integer = ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, i, 2))
             ' The slice starts at the count itself, so VuDetailedSpeedData receives the count
-            ' as its first 2 bytes. For example, count 3 gives n = 2 + 192 = 194.
-            Dim n As Integer = 2 + record_no * 64
-            If n > myBuffer.Length - i Then
+            ' as its first 2 bytes. For example, count 3 gives iLength = 2 + 192 = 194.
+            Dim iLength As Integer = 2 + iNumberOfRecords * 64
+            If iLength > myBuffer.Length - i Then
                 ' A count larger than the buffer holds is cut down to whole 64-byte blocks.
                 ' For example, count 10 in a 300-byte buffer gives 2 + (296 \ 64) × 64 = 258.
-                n = 2 + (Math.Max(0, myBuffer.Length - i - 2) \ 64) * 64
+                iLength = 2 + (Math.Max(0, myBuffer.Length - i - 2) \ 64) * 64
             End If
-            moVuExtraSpeedData = New VuDetailedSpeedData(ByteConverter.SubArray(myBuffer, i, n))
+            moVuExtraSpeedData = New VuDetailedSpeedData(ByteConverter.SubArray(myBuffer, i, iLength))
             ' i now points just past the blocks, where the signature begins if one is present.
-            i += n
+            i += iLength
             If i + cn_Signature_Length <= myBuffer.Length Then
                 moSignature = New Signature(ByteConverter.SubArray(myBuffer, i, cn_Signature_Length))
             End If

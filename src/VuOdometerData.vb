@@ -47,12 +47,12 @@ Public Class VuOdometerData
     Private Sub Expand()
         If meStatus = Enumerations.Status.Valid Then
             moVuOdometerRecords = New VuOdometerRecords
-            Dim o As VuOdometerRecord
+            Dim oVuOdometerRecord As VuOdometerRecord
             ' One record for every 8 bytes from offset 0. If the length is not a multiple of
             ' 8, the last slice is shorter than 8.
             For i As Integer = 0 To myBuffer.Length - 1 Step 8
-                o = New VuOdometerRecord(ByteConverter.SubArray(myBuffer, i, 8))
-                moVuOdometerRecords.Add(o)
+                oVuOdometerRecord = New VuOdometerRecord(ByteConverter.SubArray(myBuffer, i, 8))
+                moVuOdometerRecords.Add(oVuOdometerRecord)
             Next
             meStatus = Enumerations.Status.DataAvailable
         End If
