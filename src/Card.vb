@@ -213,59 +213,60 @@ Public Class Card
         If meStatus = Status.Loaded Then
             Try
                 Dim i As Int32
-                Dim e As EF
-                Dim d As ID
-                Dim l As Int32
+                Dim eTag As EF
+                Dim eID As ID
+                Dim iLength As Int32
                 ' The flag is recomputed on every parse. A value written through Generation2
                 ' before the first record read is overwritten.
                 mbGen2 = False
                 With myBuffer
                     i = 0
-                    ' Each block is a 5-byte header followed by l data bytes. The header holds a
-                    ' 2-byte tag, a 1-byte ID and a 2-byte length. The loop stops once fewer than
-                    ' two bytes are left, so a single trailing byte is never read as a tag.
+                    ' Each block is a 5-byte header followed by iLength data bytes. The header
+                    ' holds a 2-byte tag, a 1-byte ID and a 2-byte length. The loop stops once
+                    ' fewer than two bytes are left, so a single trailing byte is never read as a
+                    ' tag.
                     Do Until i >= .Length - 1
                         ' The tag decides which record is built. The ID byte then decides between
                         ' data and signature and between first and second generation.
-                        e = CType(ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, i, 2)), EF)
+                        eTag = CType(ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, i, 2)), EF)
                         i += 2
-                        d = CType(ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, i, 1)), ID)
+                        eID = CType(ByteConverter.ToInt32(ByteConverter.SubArray(myBuffer, i, 1)), ID)
                         i += 1
                         ' MySubArray is used here, so a length field cut off by the end of the
                         ' buffer yields the bytes that remain instead of failing.
-                        l = ByteConverter.ToInt32(MySubArray(myBuffer, i, 2))
+                        iLength = ByteConverter.ToInt32(MySubArray(myBuffer, i, 2))
                         i += 2
                         ' The card counts as second generation as soon as any block carries Data2
                         ' or ECCSignature. A mix of old and new blocks therefore still sets the
                         ' flag.
-                        If d = ID.Data2 Or d = ID.ECCSignature Then mbGen2 = True
+                        If eID = ID.Data2 Or eID = ID.ECCSignature Then mbGen2 = True
                         ' A repeated tag replaces the record built from the earlier block. A
                         ' repeated signature replaces the earlier signature on the current record.
-                        Select Case e
+                        Select Case eTag
                             Case EF.ICC
-                                Select Case d
+                                Select Case eID
                                     Case ID.Data, ID.Data2
-                                        moCardIccIdentification = New CardIccIdentification(ByteConverter.SubArray(myBuffer, i, l))
+                                        moCardIccIdentification = New CardIccIdentification(ByteConverter.SubArray(myBuffer, i, iLength))
                                     Case ID.Signature, ID.ECCSignature
                                         ' Signature blocks attach to the record built by an
                                         ' earlier data block of the same tag. If the signature
                                         ' comes first, the record is Nothing and the
                                         ' NullReferenceException ends parsing with BufferError.
-                                        moCardIccIdentification.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, l))
+                                        moCardIccIdentification.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, iLength))
                                     Case Else
                                         meStatus = Status.BufferError
                                 End Select
                             Case EF.IC
-                                Select Case d
+                                Select Case eID
                                     Case ID.Data, ID.Data2
-                                        moCardChipIdentification = New CardChipIdentification(ByteConverter.SubArray(myBuffer, i, l))
+                                        moCardChipIdentification = New CardChipIdentification(ByteConverter.SubArray(myBuffer, i, iLength))
                                     Case ID.Signature, ID.ECCSignature
-                                        moCardChipIdentification.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, l))
+                                        moCardChipIdentification.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, iLength))
                                     Case Else
                                         meStatus = Status.BufferError
                                 End Select
                             Case EF.Application_Identification
-                                Select Case d
+                                Select Case eID
                                     Case ID.Data, ID.Data2
                                         ' The card type is taken from the first byte of this
                                         ' block, and the whole block then goes to the record for
@@ -275,26 +276,26 @@ Public Class Card
                                         moCardType = New EquipmentType(ByteConverter.SubArray(myBuffer, i, 1)) 'KartenTyp feststellen
                                         Select Case moCardType.ToInt32
                                             Case Equipment.DriverCard
-                                                moDriverCardApplicationIdentification = New DriverCardApplicationIdentification(ByteConverter.SubArray(myBuffer, i, l))
+                                                moDriverCardApplicationIdentification = New DriverCardApplicationIdentification(ByteConverter.SubArray(myBuffer, i, iLength))
                                             Case Equipment.WorkshopCard
-                                                moWorkshopCardApplicationIdentification = New WorkshopCardApplicationIdentification(ByteConverter.SubArray(myBuffer, i, l))
+                                                moWorkshopCardApplicationIdentification = New WorkshopCardApplicationIdentification(ByteConverter.SubArray(myBuffer, i, iLength))
                                             Case Equipment.ControlCard
-                                                moControlCardApplicationIdentification = New ControlCardApplicationIdentification(ByteConverter.SubArray(myBuffer, i, l))
+                                                moControlCardApplicationIdentification = New ControlCardApplicationIdentification(ByteConverter.SubArray(myBuffer, i, iLength))
                                             Case Equipment.CompanyCard
-                                                moCompanyCardApplicationIdentification = New CompanyCardApplicationIdentification(ByteConverter.SubArray(myBuffer, i, l))
+                                                moCompanyCardApplicationIdentification = New CompanyCardApplicationIdentification(ByteConverter.SubArray(myBuffer, i, iLength))
                                             Case Else
                                                 'nothing to do
                                         End Select
                                     Case ID.Signature, ID.ECCSignature
                                         Select Case moCardType.ToInt32
                                             Case Equipment.DriverCard
-                                                moDriverCardApplicationIdentification.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, l))
+                                                moDriverCardApplicationIdentification.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, iLength))
                                             Case Equipment.WorkshopCard
-                                                moWorkshopCardApplicationIdentification.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, l))
+                                                moWorkshopCardApplicationIdentification.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, iLength))
                                             Case Equipment.ControlCard
-                                                moControlCardApplicationIdentification.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, l))
+                                                moControlCardApplicationIdentification.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, iLength))
                                             Case Equipment.CompanyCard
-                                                moCompanyCardApplicationIdentification.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, l))
+                                                moCompanyCardApplicationIdentification.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, iLength))
                                             Case Else
                                                 'nothing to do
                                         End Select
@@ -302,46 +303,46 @@ Public Class Card
                                         meStatus = Status.BufferError
                                 End Select
                             Case EF.Card_Certifcate
-                                Select Case d
+                                Select Case eID
                                     ' Signature blocks for certificates are accepted but not
                                     ' stored. Only the cursor moves past them.
                                     Case ID.Signature
                                     Case ID.Data
                                         ' A certificate block of exactly 195 bytes is passed on as
-                                        ' 194. Because the cursor advances by the trimmed l, the
-                                        ' dropped byte is read as the first byte of the next
-                                        ' header.
-                                        If l = 195 Then l -= 1
-                                        moCardCertificate = New Certificate(ByteConverter.SubArray(myBuffer, i, l))
+                                        ' 194. Because the cursor advances by the trimmed
+                                        ' iLength, the dropped byte is read as the first byte
+                                        ' of the next header.
+                                        If iLength = 195 Then iLength -= 1
+                                        moCardCertificate = New Certificate(ByteConverter.SubArray(myBuffer, i, iLength))
                                     Case Else
                                         meStatus = Status.BufferError
                                 End Select
                             Case EF.CA_Certificate
-                                Select Case d
+                                Select Case eID
                                     Case ID.Signature
                                     Case ID.Data
-                                        If l = 195 Then l -= 1
-                                        moMemberStateCertificate = New Certificate(ByteConverter.SubArray(myBuffer, i, l))
+                                        If iLength = 195 Then iLength -= 1
+                                        moMemberStateCertificate = New Certificate(ByteConverter.SubArray(myBuffer, i, iLength))
                                     Case ID.Data2
                                         ' A 206-byte second-generation CA certificate is passed on
                                         ' as 205.
-                                        If l = 206 Then l -= 1
-                                        moECCMemberStateCertificate = New Certificate(ByteConverter.SubArray(myBuffer, i, l))
+                                        If iLength = 206 Then iLength -= 1
+                                        moECCMemberStateCertificate = New Certificate(ByteConverter.SubArray(myBuffer, i, iLength))
                                     Case Else
                                         meStatus = Status.BufferError
                                 End Select
                             Case EF.CARD_SIGNCERTIFICATE
-                                Select Case d
+                                Select Case eID
                                     Case ID.Signature
                                     ' Only Data2 and Signature are accepted for this tag. A Data
                                     ' or ECCSignature block here sets BufferError.
                                     Case ID.Data2
-                                        moECCCardCertificate = New Certificate(ByteConverter.SubArray(myBuffer, i, l))
+                                        moECCCardCertificate = New Certificate(ByteConverter.SubArray(myBuffer, i, iLength))
                                     Case Else
                                         meStatus = Status.BufferError
                                 End Select
                             Case EF.LINK_CERTIFICATE
-                                Select Case d
+                                Select Case eID
                                     ' Link certificate blocks are skipped whatever their content,
                                     ' with no record built.
                                     Case ID.Signature, ID.Data2
@@ -349,36 +350,36 @@ Public Class Card
                                         meStatus = Status.BufferError
                                 End Select
                             Case EF.Identification
-                                Select Case d
+                                Select Case eID
                                     Case ID.Data, ID.Data2
                                         ' A 144-byte identification block is passed on as 143,
                                         ' with the same cursor shift as the other trims.
-                                        If l = 144 Then l -= 1
+                                        If iLength = 144 Then iLength -= 1
                                         ' moCardType is only set by an Application_Identification
                                         ' block. Without one earlier in the buffer this Select
                                         ' throws, and the catch marks the buffer BufferError.
                                         Select Case moCardType.ToInt32
                                             Case Equipment.DriverCard
-                                                moDriverCardIdentification = New DriverCardIdentification(ByteConverter.SubArray(myBuffer, i, l))
+                                                moDriverCardIdentification = New DriverCardIdentification(ByteConverter.SubArray(myBuffer, i, iLength))
                                             Case Equipment.WorkshopCard
-                                                moWorkshopCardIdentification = New WorkshopCardIdentification(ByteConverter.SubArray(myBuffer, i, l))
+                                                moWorkshopCardIdentification = New WorkshopCardIdentification(ByteConverter.SubArray(myBuffer, i, iLength))
                                             Case Equipment.ControlCard
-                                                moControlCardIdentification = New ControlCardIdentification(ByteConverter.SubArray(myBuffer, i, l))
+                                                moControlCardIdentification = New ControlCardIdentification(ByteConverter.SubArray(myBuffer, i, iLength))
                                             Case Equipment.CompanyCard
-                                                moCompanyCardIdentification = New CompanyCardIdentification(ByteConverter.SubArray(myBuffer, i, l))
+                                                moCompanyCardIdentification = New CompanyCardIdentification(ByteConverter.SubArray(myBuffer, i, iLength))
                                             Case Else
                                                 'nothing to do
                                         End Select
                                     Case ID.Signature, ID.ECCSignature
                                         Select Case moCardType.ToInt32
                                             Case Equipment.DriverCard
-                                                moDriverCardIdentification.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, l))
+                                                moDriverCardIdentification.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, iLength))
                                             Case Equipment.WorkshopCard
-                                                moWorkshopCardIdentification.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, l))
+                                                moWorkshopCardIdentification.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, iLength))
                                             Case Equipment.ControlCard
-                                                moControlCardIdentification.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, l))
+                                                moControlCardIdentification.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, iLength))
                                             Case Equipment.CompanyCard
-                                                moCompanyCardIdentification.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, l))
+                                                moCompanyCardIdentification.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, iLength))
                                             Case Else
                                                 'nothing to do
                                         End Select
@@ -386,71 +387,71 @@ Public Class Card
                                         meStatus = Status.BufferError
                                 End Select
                             Case EF.Card_Download_DC
-                                Select Case d
+                                Select Case eID
                                     Case ID.Data, ID.Data2
-                                        moLastCardDownload = New LastCardDownload(ByteConverter.SubArray(myBuffer, i, l))
+                                        moLastCardDownload = New LastCardDownload(ByteConverter.SubArray(myBuffer, i, iLength))
                                     Case ID.Signature, ID.ECCSignature
-                                        moLastCardDownload.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, l))
+                                        moLastCardDownload.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, iLength))
                                     Case Else
                                         meStatus = Status.BufferError
                                 End Select
                             Case EF.Driving_Licence_Info
-                                Select Case d
+                                Select Case eID
                                     Case ID.Data, ID.Data2
-                                        If l = 54 Then l -= 1
-                                        moCardDrivingLicenceInformation = New CardDrivingLicenceInformation(ByteConverter.SubArray(myBuffer, i, l))
+                                        If iLength = 54 Then iLength -= 1
+                                        moCardDrivingLicenceInformation = New CardDrivingLicenceInformation(ByteConverter.SubArray(myBuffer, i, iLength))
                                     Case ID.Signature, ID.ECCSignature
-                                        moCardDrivingLicenceInformation.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, l))
+                                        moCardDrivingLicenceInformation.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, iLength))
                                     Case Else
                                         meStatus = Status.BufferError
                                 End Select
                             Case EF.Events_Data
-                                Select Case d
+                                Select Case eID
                                     Case ID.Data, ID.Data2
                                         ' Lengths one past a multiple of 24 lose the extra byte,
                                         ' e.g. 145 = 6 * 24 + 1 becomes 144.
-                                        If l Mod 24 = 1 Then l -= 1
-                                        moCardEventData = New CardEventData(ByteConverter.SubArray(myBuffer, i, l))
+                                        If iLength Mod 24 = 1 Then iLength -= 1
+                                        moCardEventData = New CardEventData(ByteConverter.SubArray(myBuffer, i, iLength))
                                     Case ID.Signature, ID.ECCSignature
-                                        moCardEventData.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, l))
+                                        moCardEventData.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, iLength))
                                     Case Else
                                         meStatus = Status.BufferError
                                 End Select
                             Case EF.Faults_Data
-                                Select Case d
+                                Select Case eID
                                     Case ID.Data, ID.Data2
-                                        If l Mod 24 = 1 Then l -= 1
-                                        moCardFaultData = New CardFaultData(ByteConverter.SubArray(myBuffer, i, l))
+                                        If iLength Mod 24 = 1 Then iLength -= 1
+                                        moCardFaultData = New CardFaultData(ByteConverter.SubArray(myBuffer, i, iLength))
                                     Case ID.Signature, ID.ECCSignature
-                                        moCardFaultData.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, l))
+                                        moCardFaultData.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, iLength))
                                     Case Else
                                         meStatus = Status.BufferError
                                 End Select
                             Case EF.Driver_Activity_Data
-                                Select Case d
+                                Select Case eID
                                     Case ID.Data
                                         ' An odd length is made even, e.g. 13 becomes 12.
                                         ' MySubArray returns the remaining bytes if the block runs
                                         ' past the end of the buffer.
-                                        If l Mod 2 = 1 Then l -= 1
-                                        moCardDriverActivity = New CardDriverActivity(MySubArray(myBuffer, i, l))
+                                        If iLength Mod 2 = 1 Then iLength -= 1
+                                        moCardDriverActivity = New CardDriverActivity(MySubArray(myBuffer, i, iLength))
                                     Case ID.Data2
-                                        If l Mod 2 = 1 Then l -= 1
-                                        moCardDriverActivity = New CardDriverActivity(MySubArray(myBuffer, i, l))
+                                        If iLength Mod 2 = 1 Then iLength -= 1
+                                        moCardDriverActivity = New CardDriverActivity(MySubArray(myBuffer, i, iLength))
                                     Case ID.Signature
-                                        moCardDriverActivity.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, l))
+                                        moCardDriverActivity.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, iLength))
                                     Case ID.ECCSignature
-                                        moCardDriverActivity.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, l))
+                                        moCardDriverActivity.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, iLength))
                                     Case Else
                                         meStatus = Status.BufferError
                                 End Select
                             Case EF.Vehicles_Used
-                                Select Case d
+                                Select Case eID
                                     Case ID.Data
                                         ' A 2-byte lead followed by 31-byte steps. One extra byte
                                         ' is dropped, e.g. 2 + 31 * 3 + 1 = 96 becomes 95.
-                                        If (l - 2) Mod 31 = 1 Then l -= 1
-                                        moCardVehiclesUsed = New CardVehiclesUsed(ByteConverter.SubArray(myBuffer, i, l))
+                                        If (iLength - 2) Mod 31 = 1 Then iLength -= 1
+                                        moCardVehiclesUsed = New CardVehiclesUsed(ByteConverter.SubArray(myBuffer, i, iLength))
                                         ' The record is built from the bytes first and told its
                                         ' generation afterwards. Whichever of Data or Data2 comes
                                         ' last decides the flag.
@@ -458,146 +459,146 @@ Public Class Card
                                     Case ID.Data2
                                         ' Same rule with 48-byte steps, e.g. 2 + 48 * 2 + 1 = 99
                                         ' becomes 98.
-                                        If (l - 2) Mod 48 = 1 Then l -= 1
-                                        moCardVehiclesUsed = New CardVehiclesUsed(ByteConverter.SubArray(myBuffer, i, l))
+                                        If (iLength - 2) Mod 48 = 1 Then iLength -= 1
+                                        moCardVehiclesUsed = New CardVehiclesUsed(ByteConverter.SubArray(myBuffer, i, iLength))
                                         moCardVehiclesUsed.Generation2 = True
                                     Case ID.Signature
-                                        moCardVehiclesUsed.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, l))
+                                        moCardVehiclesUsed.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, iLength))
                                     Case ID.ECCSignature
-                                        moCardVehiclesUsed.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, l))
+                                        moCardVehiclesUsed.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, iLength))
                                     Case Else
                                         meStatus = Status.BufferError
                                 End Select
                             Case EF.Places
-                                Select Case d
+                                Select Case eID
                                     Case ID.Data
                                         ' A 1-byte lead followed by 10-byte steps, e.g. 1 + 10 * 2
                                         ' + 1 = 22 becomes 21.
-                                        If (l - 1) Mod 10 = 1 Then l -= 1
-                                        moCardPlaceDailyWorkPeriod = New CardPlaceDailyWorkPeriod(ByteConverter.SubArray(myBuffer, i, l))
+                                        If (iLength - 1) Mod 10 = 1 Then iLength -= 1
+                                        moCardPlaceDailyWorkPeriod = New CardPlaceDailyWorkPeriod(ByteConverter.SubArray(myBuffer, i, iLength))
                                         moCardPlaceDailyWorkPeriod.Generation2 = False
                                     Case ID.Data2
                                         ' A 2-byte lead followed by 21-byte steps, e.g. 2 + 21 * 2
                                         ' + 1 = 45 becomes 44.
-                                        If (l - 2) Mod 21 = 1 Then l -= 1
-                                        moCardPlaceDailyWorkPeriod = New CardPlaceDailyWorkPeriod(ByteConverter.SubArray(myBuffer, i, l))
+                                        If (iLength - 2) Mod 21 = 1 Then iLength -= 1
+                                        moCardPlaceDailyWorkPeriod = New CardPlaceDailyWorkPeriod(ByteConverter.SubArray(myBuffer, i, iLength))
                                         moCardPlaceDailyWorkPeriod.Generation2 = True
                                     Case ID.Signature
-                                        moCardPlaceDailyWorkPeriod.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, l))
+                                        moCardPlaceDailyWorkPeriod.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, iLength))
                                     Case ID.ECCSignature
-                                        moCardPlaceDailyWorkPeriod.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, l))
+                                        moCardPlaceDailyWorkPeriod.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, iLength))
                                     Case Else
                                         meStatus = Status.BufferError
                                 End Select
                             Case EF.Current_Usage
-                                Select Case d
+                                Select Case eID
                                     Case ID.Data, ID.Data2
                                         ' A 20-byte block is passed on as 19.
-                                        If l = 20 Then l -= 1
-                                        moCardCurrentUse = New CardCurrentUse(ByteConverter.SubArray(myBuffer, i, l))
+                                        If iLength = 20 Then iLength -= 1
+                                        moCardCurrentUse = New CardCurrentUse(ByteConverter.SubArray(myBuffer, i, iLength))
                                     Case ID.Signature, ID.ECCSignature
-                                        moCardCurrentUse.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, l))
+                                        moCardCurrentUse.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, iLength))
                                     Case Else
                                         meStatus = Status.BufferError
                                 End Select
                             Case EF.Control_Activity_Data
-                                Select Case d
+                                Select Case eID
                                     Case ID.Data, ID.Data2
                                         ' A 47-byte block is passed on as 46.
-                                        If l = 47 Then l -= 1
-                                        moCardControlActivityDataRecord = New CardControlActivityDataRecord(ByteConverter.SubArray(myBuffer, i, l))
+                                        If iLength = 47 Then iLength -= 1
+                                        moCardControlActivityDataRecord = New CardControlActivityDataRecord(ByteConverter.SubArray(myBuffer, i, iLength))
                                     Case ID.Signature, ID.ECCSignature
-                                        moCardControlActivityDataRecord.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, l))
+                                        moCardControlActivityDataRecord.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, iLength))
                                     Case Else
                                         meStatus = Status.BufferError
                                 End Select
                             Case EF.Specific_Contitions
-                                Select Case d
+                                Select Case eID
                                     Case ID.Data, ID.Data2
                                         ' A 281-byte block is passed on as 280.
-                                        If l = 281 Then l -= 1
-                                        moSpecificConditions = New SpecificConditions(ByteConverter.SubArray(myBuffer, i, l))
+                                        If iLength = 281 Then iLength -= 1
+                                        moSpecificConditions = New SpecificConditions(ByteConverter.SubArray(myBuffer, i, iLength))
                                     Case ID.Signature, ID.ECCSignature
-                                        moSpecificConditions.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, l))
+                                        moSpecificConditions.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, iLength))
                                     Case Else
                                         meStatus = Status.BufferError
                                 End Select
                             Case EF.Card_Download_WC
-                                Select Case d
+                                Select Case eID
                                     Case ID.Data, ID.Data2
                                         ' Any ID other than data or signature for a known tag sets
                                         ' BufferError but the block is still skipped by its
                                         ' length.
-                                        moNoOfCalibrationsSinceDownload = New NoOfCalibrationsSinceDownload(ByteConverter.SubArray(myBuffer, i, l))
+                                        moNoOfCalibrationsSinceDownload = New NoOfCalibrationsSinceDownload(ByteConverter.SubArray(myBuffer, i, iLength))
                                     Case ID.Signature, ID.ECCSignature
-                                        moNoOfCalibrationsSinceDownload.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, l))
+                                        moNoOfCalibrationsSinceDownload.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, iLength))
                                     Case Else
                                         meStatus = Status.BufferError
                                 End Select
                             Case EF.Calibration
-                                Select Case d
+                                Select Case eID
                                     Case ID.Data
                                         ' Data and Data2 build the same record type and differ
                                         ' only in the Generation2 flag set afterwards.
-                                        moWorkshopCardCalibrationData = New WorkshopCardCalibrationData(ByteConverter.SubArray(myBuffer, i, l))
+                                        moWorkshopCardCalibrationData = New WorkshopCardCalibrationData(ByteConverter.SubArray(myBuffer, i, iLength))
                                         moWorkshopCardCalibrationData.Generation2 = False
                                     Case ID.Data2
-                                        moWorkshopCardCalibrationData = New WorkshopCardCalibrationData(ByteConverter.SubArray(myBuffer, i, l))
+                                        moWorkshopCardCalibrationData = New WorkshopCardCalibrationData(ByteConverter.SubArray(myBuffer, i, iLength))
                                         moWorkshopCardCalibrationData.Generation2 = True
                                     Case ID.Signature, ID.ECCSignature
-                                        moWorkshopCardCalibrationData.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, l))
+                                        moWorkshopCardCalibrationData.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, iLength))
                                     Case Else
                                         meStatus = Status.BufferError
                                 End Select
                             Case EF.Sensor_Installation_Data
-                                Select Case d
+                                Select Case eID
                                     Case ID.Data, ID.Data2
-                                        moSensorInstallationSecData = New SensorInstallationSecData(ByteConverter.SubArray(myBuffer, i, l))
+                                        moSensorInstallationSecData = New SensorInstallationSecData(ByteConverter.SubArray(myBuffer, i, iLength))
                                     Case ID.Signature, ID.ECCSignature
-                                        moSensorInstallationSecData.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, l))
+                                        moSensorInstallationSecData.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, iLength))
                                     Case Else
                                         meStatus = Status.BufferError
                                 End Select
                             Case EF.Controller_Activity_Data
-                                Select Case d
+                                Select Case eID
                                     Case ID.Data, ID.Data2
-                                        moControlCardControlActivityData = New ControlCardControlActivityData(ByteConverter.SubArray(myBuffer, i, l))
+                                        moControlCardControlActivityData = New ControlCardControlActivityData(ByteConverter.SubArray(myBuffer, i, iLength))
                                     Case ID.Signature, ID.ECCSignature
-                                        moControlCardControlActivityData.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, l))
+                                        moControlCardControlActivityData.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, iLength))
                                     Case Else
                                         meStatus = Status.BufferError
                                 End Select
                             Case EF.Company_Activity_Data
-                                Select Case d
+                                Select Case eID
                                     Case ID.Data, ID.Data2
-                                        moCompanyActivityData = New CompanyActivityData(ByteConverter.SubArray(myBuffer, i, l))
+                                        moCompanyActivityData = New CompanyActivityData(ByteConverter.SubArray(myBuffer, i, iLength))
                                     Case ID.Signature, ID.ECCSignature
-                                        moCompanyActivityData.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, l))
+                                        moCompanyActivityData.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, iLength))
                                     Case Else
                                         meStatus = Status.BufferError
                                 End Select
                             Case EF.VehicleUnits_Used
-                                Select Case d
+                                Select Case eID
                                     Case ID.Data2
                                         ' A 2-byte lead followed by 10-byte steps, e.g. 2 + 10 * 2
                                         ' + 1 = 23 becomes 22. Only second-generation IDs are
                                         ' valid for this tag.
-                                        If (l - 2) Mod 10 = 1 Then l -= 1
-                                        moCardVehicleUnitsUsed = New CardVehicleUnitsUsed(ByteConverter.SubArray(myBuffer, i, l))
+                                        If (iLength - 2) Mod 10 = 1 Then iLength -= 1
+                                        moCardVehicleUnitsUsed = New CardVehicleUnitsUsed(ByteConverter.SubArray(myBuffer, i, iLength))
                                     Case ID.ECCSignature
-                                        moCardVehicleUnitsUsed.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, l))
+                                        moCardVehicleUnitsUsed.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, iLength))
                                     Case Else
                                         meStatus = Status.BufferError
                                 End Select
                             Case EF.GNSS_Places
-                                Select Case d
+                                Select Case eID
                                     Case ID.Data2
                                         ' A 2-byte lead followed by 18-byte steps, e.g. 2 + 18 * 2
                                         ' + 1 = 39 becomes 38.
-                                        If (l - 2) Mod 18 = 1 Then l -= 1
-                                        moGNSSContinuousDriving = New GNSSContinuousDriving(ByteConverter.SubArray(myBuffer, i, l))
+                                        If (iLength - 2) Mod 18 = 1 Then iLength -= 1
+                                        moGNSSContinuousDriving = New GNSSContinuousDriving(ByteConverter.SubArray(myBuffer, i, iLength))
                                     Case ID.ECCSignature
-                                        moGNSSContinuousDriving.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, l))
+                                        moGNSSContinuousDriving.Signature = New Signature(ByteConverter.SubArray(myBuffer, i, iLength))
                                     Case Else
                                         meStatus = Status.BufferError
                                 End Select
@@ -608,10 +609,10 @@ Public Class Card
                             Case Else
                                 meStatus = Status.BufferError
                         End Select
-                        ' The cursor advances by l after any trimming above. A trimmed block
-                        ' therefore moves the next header one byte earlier. If l overruns the
-                        ' buffer, i passes the end and the loop stops.
-                        i += l
+                        ' The cursor advances by iLength after any trimming above. A trimmed
+                        ' block therefore moves the next header one byte earlier. If iLength
+                        ' overruns the buffer, i passes the end and the loop stops.
+                        i += iLength
                     Loop
                 End With
             Catch ex As Exception
