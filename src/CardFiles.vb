@@ -403,45 +403,12 @@ Public Class ECCSignature
 
     End Function
 
+    '* <summary>
+    '* A card's chain is checked as a VU's is: root, member-state certificate, card certificate, signature.
+    '* </summary>
     Friend Function CheckCard(ByVal DataBuffer As Byte(), ByVal MemberStateCertificate As Certificate, ByVal EquipmentCertificate As Certificate) As Boolean
 
-        '* Define return value.
-        Dim bValid As Boolean = True
-
-        '* Try...
-        Try
-
-            Dim VU2 As VU2 = New VU2(ByteConverter.FromHex(RootCertificate))
-            Dim RootCert As ECCertificate = VU2.ParseECCertifikat()
-            '* Set DataBuffer to decode/verify signature.
-            VU2 = New VU2(MemberStateCertificate.Buffer)
-            '* Get certificate data.
-            Dim MemberStateCert As ECCertificate = VU2.ParseECCertifikat()
-            '* Verify the member-state certificate against the root.
-            bValid = VU2.VerifySignature(RootCert, MemberStateCert.Signature, MemberStateCert.SignData)
-
-            If bValid Then
-                'Verify signature
-                VU2 = New VU2(EquipmentCertificate.Buffer)
-                Dim EquipmentCert As ECCertificate = VU2.ParseECCertifikat()
-                bValid = VU2.VerifySignature(MemberStateCert, EquipmentCert.Signature, EquipmentCert.SignData)
-                If bValid And (MemberStateCert.sHolderRef = EquipmentCert.sAuthorityRef) Then
-                    bValid = VU2.VerifySignature(EquipmentCert, ByteConverter.ToHex(Me.myBuffer), ByteConverter.ToHex(DataBuffer))
-                Else
-                    bValid = False
-                End If
-            End If
-
-            '* Catch...
-        Catch ex As Exception
-
-            '* Signature MemberStateCertificate is not valid.
-            bValid = False
-
-        End Try
-
-        '* Return result.
-        Return bValid
+        Return CheckVU(DataBuffer, MemberStateCertificate, EquipmentCertificate)
 
     End Function
 
